@@ -1,0 +1,25 @@
+namespace Veltalix.Data
+{
+    public class AccessValue
+    {
+        private string gValue;
+        public AccessValue(string value)
+        {
+            gValue = value;
+        }
+        public string Value 
+        {
+            get 
+            {
+                return "'" + gValue.Replace("'", "''") + "'";
+            }
+        }
+        public string KeyValue
+        {
+            get
+            {
+                return gValue.Replace("'", "''").Replace("[", "[[]").Replace("]", "[]]");
+            }
+        }
+    }
+}

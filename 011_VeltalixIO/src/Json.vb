@@ -1,0 +1,176 @@
+''' <summary>
+''' Veltalix.IO.Json对象
+''' </summary>
+Public Class Json
+    Implements IDisposable
+
+    ''' <summary>
+    ''' Object对象
+    ''' </summary>
+    Private MyObject As New ObjectIntegrated
+    ''' <summary>
+    ''' Object对象
+    ''' </summary>
+    Public ReadOnly Property [Object]() As ObjectIntegrated
+        Get
+            Return MyObject
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' 字符串缓存
+    ''' </summary>
+    Private MyStrings As New List(Of StringCache)
+    ''' <summary>
+    ''' 字符串缓存
+    ''' </summary>
+    Private Structure StringCache
+        Dim Name As String
+        Dim [String] As String
+    End Structure
+
+    ''' <summary>
+    ''' 将转义字符还原
+    ''' </summary>
+    ''' <param name="str">字符串值</param>
+    ''' <returns>召回后的值</returns>
+    ''' <exception cref="System.Exception">无效的'\'指代,如只需输入'\'字符,请使用'\\'</exception>
+    Private Function getValueStr(ByVal str As String) As Object
+        Dim value As String = ""
+        Dim ckzt As Boolean = False
+        For i As Integer = 0 To str.Length - 1
+            Select Case str(i)
+                Case "\"c
+                    If ckzt = True Then
+                        value += "\"
+                        ckzt = False
+                    Else
+                        ckzt = True
+                    End If
+                Case "n"c
+                    If ckzt Then
+                        value += vbNewLine
+                        ckzt = False
+                    Else
+                        value += str(i)
+                    End If
+                Case Else
+                    If ckzt Then Throw New Exception("无效的'\'指代,如只需输入'\'字符,请使用'\\'")
+                    value += str(i)
+            End Select
+        Next
+        Return value
+    End Function
+    ''' <summary>
+    ''' 从字符串加载
+    ''' </summary>
+    ''' <param name="str">字符串文本</param>
+    ''' <exception cref="System.Exception">语法不正确</exception>
+    Public Sub LoadFromString(ByVal str As String)
+        Dim lineNumber As Integer = 1
+        str = str.Trim
+        If str.StartsWith("{") And str.EndsWith("}") Then
+            Dim JsonStr As String = str
+            Dim nowObject As ObjectIntegrated = MyObject
+            Dim TmpKeyName As String = ""
+            Dim TmpKeyValue2 As String = ""
+            Dim TmpKeyValue As String = ""
+            Dim QuoteBoo As Boolean = False
+            Dim ArrayBoo As Boolean = False
+            For tmpI As Integer = 1 To Len(JsonStr) - 2
+                Dim str1 As String = JsonStr.Substring(tmpI, 1)
+                Select Case str1
+                    Case ":"
+                        If QuoteBoo = False And ArrayBoo = False Then
+                            TmpKeyName = TmpKeyValue.Trim
+                            TmpKeyValue = ""
+                        Else
+                            TmpKeyValue += str1
+                        End If
+
+                    Case ","
+                        If QuoteBoo = False And ArrayBoo = False Then
+                            If TmpKeyName <> "" Then
+                                TmpKeyValue2 = getValueStr(TmpKeyValue)
+
+                                Dim tmpItem As New ObjectItem
+                                tmpItem.Name = TmpKeyName
+                                tmpItem.Value = TmpKeyValue2
+                                nowObject.Items.Add(tmpItem)
+                                TmpKeyName = ""
+                                TmpKeyValue = ""
+                            End If
+                        Else
+                            TmpKeyValue += str1
+                        End If
+                    Case """"
+                        QuoteBoo = Not QuoteBoo
+                    Case " "
+                        If QuoteBoo = True Or ArrayBoo Then
+                            TmpKeyValue += " "
+                        End If
+                    Case "["
+                        ArrayBoo = True
+                        TmpKeyValue += str1
+                    Case "]"
+                        ArrayBoo = False
+                        TmpKeyValue += str1
+                    Case "{"
+                        Dim TmpObj As New ObjectIntegrated(nowObject)
+                        TmpObj.Name = TmpKeyName
+                        nowObject.Objects.Add(TmpObj)
+                        nowObject = TmpObj
+                        TmpKeyName = ""
+                    Case "}"
+                        If TmpKeyName <> "" Then
+                            TmpKeyValue2 = getValueStr(TmpKeyValue)
+
+                            Dim TmpItem As New ObjectItem
+                            TmpItem.Name = TmpKeyName
+                            TmpItem.Value = TmpKeyValue2
+                            nowObject.Items.Add(TmpItem)
+                            TmpKeyValue = ""
+                            TmpKeyName = ""
+                        End If
+                        nowObject = nowObject.Parent
+                    Case vbNewLine, vbLf
+                        TmpKeyValue += ""
+                        lineNumber += 1
+                    Case vbCr
+                        TmpKeyValue += ""
+                    Case Else
+                        TmpKeyValue += str1
+                End Select
+            Next
+            If TmpKeyName <> "" Then
+                TmpKeyValue2 = getValueStr(TmpKeyValue)
+
+                Dim TmpItem As New ObjectItem
+                TmpItem.Name = TmpKeyName
+                TmpItem.Value = TmpKeyValue2
+                nowObject.Items.Add(TmpItem)
+                TmpKeyValue = ""
+            End If
+        Else
+            Throw New Exception("语法不正确")
+        End If
+    End Sub
+
+#Region "IDisposable Support"
+    Private disposedValue As Boolean
+    Protected Overridable Sub Dispose(disposing As Boolean)
+        If Not disposedValue Then
+            If disposing Then
+
+            End If
+
+        End If
+        disposedValue = True
+    End Sub
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Dispose(True)
+        GC.SuppressFinalize(Me)
+    End Sub
+#End Region
+
+End Class

@@ -1,0 +1,8 @@
+Namespace AccountsCategory
+''' <summary>
+''' An ordered list of category rows.
+''' </summary>
+Public Class StructureCollection : Inherits Collections.ObjectModel.Collection(Of [Structure])
+
+End Class
+End Namespace
