@@ -16,6 +16,22 @@ Public Class Json
             Return MyObject
         End Get
     End Property
+    ''' <summary>
+    ''' 根对象的数据菜单
+    ''' </summary>
+    Public ReadOnly Property Items As ObjectCollection
+        Get
+            Return MyObject.Items
+        End Get
+    End Property
+    ''' <summary>
+    ''' 根对象的子对象
+    ''' </summary>
+    Public ReadOnly Property Objects As ObjectIntegratedCollection
+        Get
+            Return MyObject.Objects
+        End Get
+    End Property
 
     ''' <summary>
     ''' 字符串缓存
