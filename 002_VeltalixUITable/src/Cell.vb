@@ -1,4 +1,4 @@
-Imports Veltalix.UI.String
+Imports Veltalix.String
 ''' <summary>
 ''' A cell keeps only text. The numeric properties convert on every read and write, so no number is
 ''' cached.

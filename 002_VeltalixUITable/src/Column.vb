@@ -1,4 +1,4 @@
-Imports Veltalix.UI.String
+Imports Veltalix.String
 Public Class Column
     Implements IDisposable
     Private MyName As String

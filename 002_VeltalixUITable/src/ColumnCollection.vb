@@ -1,4 +1,4 @@
-Imports Veltalix.UI.String
+Imports Veltalix.String
 ''' <summary>
 ''' Columns are kept in an array that stays Nothing while empty and grows by one element per Add.
 ''' </summary>

@@ -85,6 +85,68 @@ Partial Public Class Table
 
 #Region "JU类:表格"
 
+    Public Sub New()
+        InitializeComponent()
+        MyColumns = New ColumnCollection
+        MyColumnSubs = New ColumnSubCollection
+        MyRows = New RowCollection(Me)
+        _StatisticsRow = New Row(Me)
+        ' A new table starts with four columns: DataTable and ViewTable set up columns 1 to 3 and
+        ' the caption in Statistics(0) before any caller replaces them.
+        For i As Integer = 1 To 4
+            MyColumns.Add("Column" & i, "Column" & i, 100)
+        Next
+        MyVScroll = New VerticalScroll
+        MyVScroll.Change = 1
+        MyHScroll = New HorizontalScroll
+        MyHScroll.Change = 20
+
+        MyBorderColor = Color.SteelBlue
+        MyHeadLineColor = Color.SteelBlue
+        MyGirdLineColor = Color.LightSteelBlue
+        MyHeadTopColor = Color.White
+        MyHeadBottomColor = Color.LightSteelBlue
+        MyScrollLightColor = Color.White
+        MyScrollDarkColor = Color.Gainsboro
+        MyScrollButtonLightColor = Color.WhiteSmoke
+        MyScrollButtonDarkColor = Color.Silver
+        MyScrollOverDarkColor = Color.SteelBlue
+        MyScrollOverLightColor = Color.LightSkyBlue
+        _StatisticsBarColors = New Colors With {.BackgroundColor = Color.LemonChiffon, .TextColor = Color.Black}
+        _SelectRowColors = New Colors With {.BackgroundColor = Color.AliceBlue, .TextColor = Color.Black}
+        _SelectCellColors = New Colors With {.BackgroundColor = Color.LightSkyBlue, .TextColor = Color.Black}
+        MyFont = New Font("宋体", 9)
+
+        MyRowIndex = -1
+        MyColumnIndex = -1
+        UnitHeight = 22
+        HeadUnitHeight = 21
+        StatisticsVisiable = True
+        UpdateColumns()
+    End Sub
+
+    ''' <summary>
+    ''' Lays out the header band, the body under it and the two scroll bars from the control's size.
+    ''' </summary>
+    Private Sub UpdateObjectSize()
+        Const ScrollSize As Integer = 17
+        MyMaxDepth = MyColumns.MaxDepth
+        MyHeadsHeight = HeadUnitHeight * MyMaxDepth
+        MyColumnsWidth = 0
+        For i As Integer = 0 To MyColumns.Count - 1
+            If MyColumns(i).Visible Then MyColumnsWidth += MyColumns(i).Width
+            ' A money header keeps a 15 px strip of place labels under its caption.
+            If MyColumns(i).IsMoney AndAlso MyHeadsHeight < HeadUnitHeight + 15 Then MyHeadsHeight = HeadUnitHeight + 15
+        Next
+        MyHScroll.Loaction = New Point(0, Me.Height - ScrollSize)
+        MyHScroll.Size = New Size(Me.Width - ScrollSize, ScrollSize)
+        MyVScroll.Loaction = New Point(Me.Width - ScrollSize, MyHeadsHeight)
+        MyVScroll.Size = New Size(ScrollSize, Me.Height - ScrollSize - MyHeadsHeight)
+        Dim BodyHeight As Integer = Me.Height - MyHeadsHeight - ScrollSize
+        If StatisticsVisiable Then BodyHeight -= UnitHeight
+        MyTableRect = New Rectangle(0, MyHeadsHeight, Me.Width - ScrollSize, Math.Max(BodyHeight, 0))
+    End Sub
+
     Public Property HeadUnitHeight() As Integer '每个表头单元的高度
 
     '栏目集合
@@ -953,7 +1015,7 @@ Partial Public Class Table
                     br.WrapMode = Drawing2D.WrapMode.Tile
                     g1.FillEllipse(br, MyHScroll.DHTCirDiameter, 0, MyHScroll.DHTCirDiameter, MyHScroll.DHTCirDiameter)
                     g1.FillEllipse(br, MyHScroll.Width - MyHScroll.DHTCirDiameter * 2 - 1, 0, MyHScroll.DHTCirDiameter, MyHScroll.DHTCirDiameter)
-                    g1.FillRectangle(br, MyHScroll.DHTCirDiameter * 1.5, 0, MyHScroll.Width - MyHScroll.DHTCirDiameter * 3 - 1, MyHScroll.DHTCirDiameter)
+                    g1.FillRectangle(br, CInt(MyHScroll.DHTCirDiameter * 1.5), 0, MyHScroll.Width - MyHScroll.DHTCirDiameter * 3 - 1, MyHScroll.DHTCirDiameter)
                 End Using
 
                 '可用滚动条
@@ -1029,7 +1091,7 @@ Partial Public Class Table
                     '仅画四个角落的半圓
                     g1.FillEllipse(BR, 0, MyVScroll.DHTCirDiameter, MyVScroll.DHTCirDiameter, MyVScroll.DHTCirDiameter)
                     g1.FillEllipse(BR, 0, MyVScroll.Height - MyVScroll.DHTCirDiameter * 2 - 1, MyVScroll.DHTCirDiameter, MyVScroll.DHTCirDiameter)
-                    g1.FillRectangle(BR, 0, MyHScroll.DHTCirDiameter * 1.5, MyVScroll.Width - 1, MyVScroll.Height - MyVScroll.DHTCirDiameter * 3 - 1)
+                    g1.FillRectangle(BR, 0, CInt(MyHScroll.DHTCirDiameter * 1.5), MyVScroll.Width - 1, MyVScroll.Height - MyVScroll.DHTCirDiameter * 3 - 1)
                 End Using
 
                 '可用滚动条
