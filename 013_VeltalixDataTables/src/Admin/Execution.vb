@@ -2,7 +2,7 @@ Imports System.Data.OleDb
 Imports Veltalix.Data
 Namespace Admin
 Public Class Execution
-    Inherits Veltalix.Data.Base
+    Inherits Veltalix.Data.Tables.Base
     Dim MyStructure As [Structure] = New [Structure]()
     Dim MyStructureCollection As StructureCollection = New StructureCollection()
     Dim MyConnStr As String = ""

@@ -29,15 +29,15 @@ Namespace Product
         Public Sub Add()
             Using Conn As New OleDB(MyConnStr)
                 Dim mBelong As Double = MyStructure.Belong
-                Dim mBelongPath As String = (New Veltalix.ClassAccessValue(MyStructure.BelongPath)).Value
-                Dim mCode As String = (New Veltalix.ClassAccessValue(MyStructure.Code)).Value
-                Dim mInitials As String = (New Veltalix.ClassAccessValue(MyStructure.Initials)).Value
-                Dim mName As String = (New Veltalix.ClassAccessValue(MyStructure.Name)).Value
+                Dim mBelongPath As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.BelongPath)).Value
+                Dim mCode As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Code)).Value
+                Dim mInitials As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Initials)).Value
+                Dim mName As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Name)).Value
                 Dim mPrice As Double = MyStructure.Price
                 Dim mPurchasePrice As Double = MyStructure.PurchasePrice
                 Dim mSafeStock As Double = MyStructure.SafeStock
                 Dim mStock As Double = MyStructure.Stock
-                Dim mUnit As String = (New Veltalix.ClassAccessValue(MyStructure.Unit)).Value
+                Dim mUnit As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Unit)).Value
 
                 Conn.NewCmd("INSERT INTO [Product] ([Belong],[BelongPath],[Code],[Initials],[Name],[Price],[PurchasePrice],[SafeStock],[Stock],[Unit]) VALUES (" & mBelong & "," & mBelongPath & "," & mCode & "," & mInitials & "," & mName & "," & mPrice & "," & mPurchasePrice & "," & mSafeStock & "," & mStock & "," & mUnit & ")")
                 Conn.ExecuteNonQuery()
@@ -113,16 +113,16 @@ Namespace Product
         Public Sub UpdateByID()
             Using Conn As New OleDB(MyConnStr)
                 Dim mBelong As Double = MyStructure.Belong
-                Dim mBelongPath As String = (New Veltalix.ClassAccessValue(MyStructure.BelongPath)).Value
-                Dim mCode As String = (New Veltalix.ClassAccessValue(MyStructure.Code)).Value
+                Dim mBelongPath As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.BelongPath)).Value
+                Dim mCode As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Code)).Value
                 Dim mID As Long = MyStructure.ID
-                Dim mInitials As String = (New Veltalix.ClassAccessValue(MyStructure.Initials)).Value
-                Dim mName As String = (New Veltalix.ClassAccessValue(MyStructure.Name)).Value
+                Dim mInitials As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Initials)).Value
+                Dim mName As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Name)).Value
                 Dim mPrice As Double = MyStructure.Price
                 Dim mPurchasePrice As Double = MyStructure.PurchasePrice
                 Dim mSafeStock As Double = MyStructure.SafeStock
                 Dim mStock As Double = MyStructure.Stock
-                Dim mUnit As String = (New Veltalix.ClassAccessValue(MyStructure.Unit)).Value
+                Dim mUnit As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Unit)).Value
 
                 Conn.NewCmd("UPDATE [Product] SET [Belong]=" & mBelong & ",[BelongPath]=" & mBelongPath & ",[Code]=" & mCode & ",[Initials]=" & mInitials & ",[Name]=" & mName & ",[Price]=" & mPrice & ",[PurchasePrice]=" & mPurchasePrice & ",[SafeStock]=" & mSafeStock & ",[Stock]=" & mStock & ",[Unit]=" & mUnit & " where [ID]=" & mID)
                 Conn.ExecuteNonQuery()
@@ -156,7 +156,7 @@ Namespace Product
             Me.Structure.Clear()
             Using Conn As New OleDB()
                 Conn.setConn(gstrConn)
-                Dim mName As String = (New Veltalix.ClassAccessValue(Name)).Value
+                Dim mName As String = (New Veltalix.Data.Tables.ClassAccessValue(Name)).Value
                 Conn.NewCmd("SELECT * FROM [Product] where [Name]=" & mName)
                 Conn.ExecuteReader()
 
@@ -170,7 +170,7 @@ Namespace Product
             Me.StructureCollection.Clear()
             Using Conn As New OleDB()
                 Conn.setConn(gstrConn)
-                Dim mKey As String = "'%" & (New Veltalix.ClassAccessValue(Key)).KeyValue & "%'"
+                Dim mKey As String = "'%" & (New Veltalix.Data.Tables.ClassAccessValue(Key)).KeyValue & "%'"
                 Conn.NewCmd("select [Product].*,[ProductCategory].[Name] as [BelongName] from [Product],[ProductCategory] where [Product].[Belong]=[ProductCategory].[ID] and ([ProductCategory].Name like " & mKey & " or [ProductCategory].Initials like " & mKey & " or [Product].Name like " & mKey & " or [Product].Initials like " & mKey & " or [Product].Code like " & mKey & ") order by [Product].[Name] asc")
                 Conn.ExecuteReader()
                 While Conn.DataReader.Read

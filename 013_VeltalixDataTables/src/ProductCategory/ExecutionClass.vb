@@ -29,9 +29,9 @@ Namespace ProductCategory
         Public Sub Add()
             Using Conn As New OleDB(MyConnStr)
                 Dim mBelong As Double = MyStructure.Belong
-                Dim mBelongPath As String = (New Veltalix.ClassAccessValue(MyStructure.BelongPath)).Value
-                Dim mInitials As String = (New Veltalix.ClassAccessValue(MyStructure.Initials)).Value
-                Dim mName As String = (New Veltalix.ClassAccessValue(MyStructure.Name)).Value
+                Dim mBelongPath As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.BelongPath)).Value
+                Dim mInitials As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Initials)).Value
+                Dim mName As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Name)).Value
 
                 Conn.NewCmd("INSERT INTO [ProductCategory] ([Belong],[BelongPath],[Initials],[Name]) VALUES (" & mBelong & "," & mBelongPath & "," & mInitials & "," & mName & ")")
                 Conn.ExecuteNonQuery()
@@ -95,10 +95,10 @@ Namespace ProductCategory
         Public Sub UpdateByID()
             Using Conn As New OleDB(MyConnStr)
                 Dim mBelong As Double = MyStructure.Belong
-                Dim mBelongPath As String = (New Veltalix.ClassAccessValue(MyStructure.BelongPath)).Value
+                Dim mBelongPath As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.BelongPath)).Value
                 Dim mID As Long = MyStructure.ID
-                Dim mInitials As String = (New Veltalix.ClassAccessValue(MyStructure.Initials)).Value
-                Dim mName As String = (New Veltalix.ClassAccessValue(MyStructure.Name)).Value
+                Dim mInitials As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Initials)).Value
+                Dim mName As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Name)).Value
 
                 Conn.NewCmd("UPDATE [ProductCategory] SET [Belong]=" & mBelong & ",[BelongPath]=" & mBelongPath & ",[Initials]=" & mInitials & ",[Name]=" & mName & " where [ID]=" & mID)
                 Conn.ExecuteNonQuery()
@@ -131,7 +131,7 @@ Namespace ProductCategory
             Me.StructureCollection.Clear()
             Using Conn As New OleDB()
                 Conn.setConn(gstrConn)
-                Dim mBelongPath As String = (New Veltalix.ClassAccessValue(BelongPath)).Value
+                Dim mBelongPath As String = (New Veltalix.Data.Tables.ClassAccessValue(BelongPath)).Value
                 Conn.NewCmd("SELECT * FROM [ProductCategory] where [BelongPath]=" & mBelongPath)
                 Conn.ExecuteReader()
 

@@ -28,15 +28,15 @@ Namespace ProductStock
 #Region " 方法 "
         Public Sub Add()
             Using Conn As New OleDB(MyConnStr)
-                Dim mDate As String = (New Veltalix.ClassAccessValue(MyStructure.Date)).Value
+                Dim mDate As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Date)).Value
                 Dim mIn As Double = MyStructure.In
                 Dim mOut As Double = MyStructure.Out
-                Dim mProductID As String = (New Veltalix.ClassAccessValue(MyStructure.ProductID)).Value
-                Dim mRemarks As String = (New Veltalix.ClassAccessValue(MyStructure.Remarks)).Value
-                Dim mSellCode As String = (New Veltalix.ClassAccessValue(MyStructure.SellCode)).Value
-                Dim mSummary As String = (New Veltalix.ClassAccessValue(MyStructure.Summary)).Value
-                Dim mTime As String = (New Veltalix.ClassAccessValue(MyStructure.Time)).Value
-                Dim mUserName As String = (New Veltalix.ClassAccessValue(MyStructure.UserName)).Value
+                Dim mProductID As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.ProductID)).Value
+                Dim mRemarks As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Remarks)).Value
+                Dim mSellCode As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.SellCode)).Value
+                Dim mSummary As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Summary)).Value
+                Dim mTime As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Time)).Value
+                Dim mUserName As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.UserName)).Value
 
                 Conn.NewCmd("INSERT INTO [ProductStock] ([Date],[In],[Out],[ProductID],[Remarks],[SellCode],[Summary],[Time],[UserName]) VALUES (" & mDate & "," & mIn & "," & mOut & "," & mProductID & "," & mRemarks & "," & mSellCode & "," & mSummary & "," & mTime & "," & mUserName & ")")
                 Conn.ExecuteNonQuery()
@@ -109,16 +109,16 @@ Namespace ProductStock
 
         Public Sub UpdateByID()
             Using Conn As New OleDB(MyConnStr)
-                Dim mDate As String = (New Veltalix.ClassAccessValue(MyStructure.Date)).Value
+                Dim mDate As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Date)).Value
                 Dim mID As Long = MyStructure.ID
                 Dim mIn As Double = MyStructure.In
                 Dim mOut As Double = MyStructure.Out
-                Dim mProductID As String = (New Veltalix.ClassAccessValue(MyStructure.ProductID)).Value
-                Dim mRemarks As String = (New Veltalix.ClassAccessValue(MyStructure.Remarks)).Value
-                Dim mSellCode As String = (New Veltalix.ClassAccessValue(MyStructure.SellCode)).Value
-                Dim mSummary As String = (New Veltalix.ClassAccessValue(MyStructure.Summary)).Value
-                Dim mTime As String = (New Veltalix.ClassAccessValue(MyStructure.Time)).Value
-                Dim mUserName As String = (New Veltalix.ClassAccessValue(MyStructure.UserName)).Value
+                Dim mProductID As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.ProductID)).Value
+                Dim mRemarks As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Remarks)).Value
+                Dim mSellCode As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.SellCode)).Value
+                Dim mSummary As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Summary)).Value
+                Dim mTime As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Time)).Value
+                Dim mUserName As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.UserName)).Value
 
                 Conn.NewCmd("UPDATE [ProductStock] SET [Date]=" & mDate & ",[In]=" & mIn & ",[Out]=" & mOut & ",[ProductID]=" & mProductID & ",[Remarks]=" & mRemarks & ",[SellCode]=" & mSellCode & ",[Summary]=" & mSummary & ",[Time]=" & mTime & ",[UserName]=" & mUserName & " where [ID]=" & mID)
                 Conn.ExecuteNonQuery()

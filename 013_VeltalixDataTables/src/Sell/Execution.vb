@@ -4,7 +4,7 @@ Namespace Sell
 ''' Structure, and multi-row loads fill StructureCollection.
 ''' </summary>
 Public Class Execution
-    Inherits Veltalix.Data.Execution.Base
+    Inherits Veltalix.Data.Tables.Base
     Private MyStructure As Sell.Structure = New Sell.Structure
     Public ReadOnly Property [Structure]() As Sell.Structure
         Get

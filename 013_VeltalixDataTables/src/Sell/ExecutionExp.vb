@@ -8,6 +8,9 @@ Public Class ExecutionExp : Inherits Execution
         MyBase.New(ConnStr)
         gstrConn = ConnStr
     End Sub
+    ''' <summary>
+    ''' Removes every line of a ticket; True when it had any.
+    ''' </summary>
     Public Function DeleteByCode(ByVal TheCode As String) As Boolean
         Dim TheListHasItems As Boolean = False
         Me.Structure.Clear()
@@ -17,6 +20,11 @@ Public Class ExecutionExp : Inherits Execution
             MyOleDB.NewCmd("SELECT * FROM [Sell] where [SellCode]=" & Code)
             MyOleDB.ExecuteReader()
             TheListHasItems = FillData(MyOleDB.DataReader, Me.Structure)
+        End Using
+        Using MyOleDB As New Data.OleDB(gstrConn)
+            MyOleDB.NewCmd("DELETE FROM [Sell] where [SellCode]=@SellCode")
+            MyOleDB.AddParameter("@SellCode", TheCode)
+            MyOleDB.ExecuteNonQuery()
         End Using
         Return TheListHasItems
     End Function

@@ -4,7 +4,7 @@ Namespace SellList
 ''' Structure, and multi-row loads fill StructureCollection.
 ''' </summary>
 Public Class Execution
-    Inherits Data.Execution.Base
+    Inherits Veltalix.Data.Tables.Base
     Private MyStructure As [Structure] = New [Structure]
     Public ReadOnly Property [Structure]() As [Structure]
         Get

@@ -1,0 +1,19 @@
+-- The shop's database: every table and column that the program's SQL uses.
+-- Date is "yyyy-MM-dd", Time is "yyyy-MM-dd HH:mm:ss"; money and amounts are doubles.
+CREATE TABLE [Admin] ([ID] INTEGER PRIMARY KEY AUTOINCREMENT, [UserName] TEXT DEFAULT '', [Password] TEXT DEFAULT '', [GroupID] REAL DEFAULT 0);
+CREATE TABLE [Client] ([ID] INTEGER PRIMARY KEY AUTOINCREMENT, [Code] TEXT DEFAULT '', [Name] TEXT DEFAULT '', [Company] TEXT DEFAULT '', [Tel] TEXT DEFAULT '', [Fix] TEXT DEFAULT '', [QQ] TEXT DEFAULT '', [EMail] TEXT DEFAULT '', [Address] TEXT DEFAULT '', [Remarks] TEXT DEFAULT '', [Payables] REAL DEFAULT 0);
+CREATE TABLE [ClientAccounts] ([ID] INTEGER PRIMARY KEY AUTOINCREMENT, [ClientID] INTEGER DEFAULT 0, [Date] TEXT DEFAULT '', [Time] TEXT DEFAULT '', [Summary] TEXT DEFAULT '', [Payables] REAL DEFAULT 0, [Paid] REAL DEFAULT 0, [Receipt] TEXT DEFAULT '', [Remarks] TEXT DEFAULT '', [UserName] TEXT DEFAULT '');
+CREATE TABLE [Dealer] ([ID] INTEGER PRIMARY KEY AUTOINCREMENT, [Code] TEXT DEFAULT '', [Name] TEXT DEFAULT '', [Company] TEXT DEFAULT '', [Tel] TEXT DEFAULT '', [Fix] TEXT DEFAULT '', [QQ] TEXT DEFAULT '', [EMail] TEXT DEFAULT '', [Address] TEXT DEFAULT '', [Remarks] TEXT DEFAULT '', [Payables] REAL DEFAULT 0);
+CREATE TABLE [DealerAccounts] ([ID] INTEGER PRIMARY KEY AUTOINCREMENT, [ClientID] INTEGER DEFAULT 0, [Date] TEXT DEFAULT '', [Time] TEXT DEFAULT '', [Summary] TEXT DEFAULT '', [Payables] REAL DEFAULT 0, [Paid] REAL DEFAULT 0, [Receipt] TEXT DEFAULT '', [Remarks] TEXT DEFAULT '', [UserName] TEXT DEFAULT '');
+CREATE TABLE [ProductCategory] ([ID] INTEGER PRIMARY KEY AUTOINCREMENT, [Name] TEXT DEFAULT '', [Initials] TEXT DEFAULT '', [Belong] REAL DEFAULT 0, [BelongPath] TEXT DEFAULT '');
+CREATE TABLE [Product] ([ID] INTEGER PRIMARY KEY AUTOINCREMENT, [Code] TEXT DEFAULT '', [Name] TEXT DEFAULT '', [Initials] TEXT DEFAULT '', [Unit] TEXT DEFAULT '', [Belong] REAL DEFAULT 0, [BelongPath] TEXT DEFAULT '', [Price] REAL DEFAULT 0, [PurchasePrice] REAL DEFAULT 0, [SafeStock] REAL DEFAULT 0, [Stock] REAL DEFAULT 0);
+CREATE TABLE [ProductStock] ([ID] INTEGER PRIMARY KEY AUTOINCREMENT, [ProductID] TEXT DEFAULT '', [SellCode] TEXT DEFAULT '', [Date] TEXT DEFAULT '', [Time] TEXT DEFAULT '', [Summary] TEXT DEFAULT '', [In] REAL DEFAULT 0, [Out] REAL DEFAULT 0, [Remarks] TEXT DEFAULT '', [UserName] TEXT DEFAULT '');
+CREATE TABLE [Sell] ([ID] INTEGER PRIMARY KEY AUTOINCREMENT, [SellCode] TEXT DEFAULT '', [ProductID] REAL DEFAULT 0, [ProductName] TEXT DEFAULT '', [ProductPrice] REAL DEFAULT 0, [Price] REAL DEFAULT 0, [Amount] REAL DEFAULT 0, [Discount] REAL DEFAULT 0, [Cess] REAL DEFAULT 0, [Total] REAL DEFAULT 0, [Remarks] TEXT DEFAULT '');
+CREATE TABLE [SellList] ([ID] INTEGER PRIMARY KEY AUTOINCREMENT, [Code] TEXT DEFAULT '', [ClientID] REAL DEFAULT 0, [Date] TEXT DEFAULT '', [Time] TEXT DEFAULT '', [Status] TEXT DEFAULT '', [Total] REAL DEFAULT 0, [TotalFinal] REAL DEFAULT 0, [Cash] REAL DEFAULT 0, [AccountsBefore] REAL DEFAULT 0, [UserName] TEXT DEFAULT '');
+CREATE TABLE [Accounts] ([ID] INTEGER PRIMARY KEY AUTOINCREMENT, [Date] TEXT DEFAULT '', [Time] TEXT DEFAULT '', [Category] TEXT DEFAULT '', [Summary] TEXT DEFAULT '', [Income] REAL DEFAULT 0, [Outlay] REAL DEFAULT 0, [Receipt] TEXT DEFAULT '', [Remarks] TEXT DEFAULT '');
+CREATE TABLE [AccountsCategory] ([ID] INTEGER PRIMARY KEY AUTOINCREMENT, [Code] TEXT DEFAULT '', [Name] TEXT DEFAULT '', [Initials] TEXT DEFAULT '');
+INSERT INTO [ProductCategory] ([ID], [Name], [Initials], [Belong], [BelongPath]) VALUES (1, '其他', 'QT', 0, '0');
+INSERT INTO [AccountsCategory] ([Code], [Name], [Initials]) VALUES ('1001', '主营业务收入', 'ZYYWSR');
+INSERT INTO [AccountsCategory] ([Code], [Name], [Initials]) VALUES ('1002', '主营业务成本', 'ZYYWCB');
+INSERT INTO [AccountsCategory] ([Code], [Name], [Initials]) VALUES ('1003', '应收账款', 'YSZK');
+INSERT INTO [Admin] ([UserName], [Password], [GroupID]) VALUES ('admin', 'admin', 0);
