@@ -10,4 +10,12 @@ Module ModPub
         MyIndex += 1
         Return MyIndex
     End Function
+
+    ''' <summary>The number a text holds; 0 when it holds none.</summary>
+    <Runtime.CompilerServices.Extension()>
+    Public Function toInteger(ByVal Text As String) As Integer
+        Dim Result As Integer = 0
+        Integer.TryParse(Text, Result)
+        Return Result
+    End Function
 End Module

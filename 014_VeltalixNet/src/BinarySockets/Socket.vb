@@ -152,6 +152,11 @@ Namespace BinarySockets
             End Select
         End Sub
 
+        ''' <summary>Handles one frame received outside this wrapper's own receive thread.</summary>
+        Friend Sub Take(ByVal bytes() As Byte)
+            RaiseGetBytes(Me, bytes)
+        End Sub
+
         Public Sub SendFile(ByVal Path As String)
             Try
                 MySendPath = Path
