@@ -416,7 +416,7 @@ namespace ixvodex
 
                 this.Text = jClient.Items["Name"].Value + " V" + jClient.Items["Ver"].Value;
                 string sHost = ((Json)Pub.Jsons.System).Object.Objects["Server"].Items["Host"].Value;
-                int iPort = Ly.String.Source(((Json)Pub.Jsons.System).Object.Objects["Server"].Items["Port"].Value).toInteger;
+                int iPort = Veltalix.String.Source(((Json)Pub.Jsons.System).Object.Objects["Server"].Items["Port"].Value).toInteger;
 
                 Pub.App.TcpClient = new Veltalix.Net.TcpClient();
                 Pub.App.TcpClient.HeartBeat = 10000;
@@ -795,7 +795,7 @@ namespace ixvodex
             XorKeyPositioning.Encryption(hsn, ref ks);
             for (int i = 0; i < ks.Length; i++)
             {
-                HexKey += ((Ly.Integer)(int)ks[i]).toHex.PadLeft(2,'0');
+                HexKey += ((Veltalix.Integer)(int)ks[i]).toHex.PadLeft(2,'0');
             }
             using (Json jxSend = new Json())
             {//通过以上途径获得服务器验证
@@ -805,7 +805,7 @@ namespace ixvodex
                     jxSend.Items["HardID"].Value = hsn;
                     jxSend.Items["ActType"].Value = iActType.ToString();
                     string host = ((Json)Pub.Jsons.System).Object.Objects["Server"].Items["Host"].Value;
-                    int port = Ly.String.Source(((Json)Pub.Jsons.System).Object.Objects["Server"].Items["Port"].Value).toInteger;
+                    int port = Veltalix.String.Source(((Json)Pub.Jsons.System).Object.Objects["Server"].Items["Port"].Value).toInteger;
                     if (Pub.GetServerRequest(host, port, jxSend, jx))
                     {
                         if (jx.Items["Status"].Value == "1")
@@ -876,8 +876,8 @@ namespace ixvodex
             {
                 for (int i = 0; i < HardNumber.Length; i += 4)
                 {
-                    hstr += ((char)Ly.Integer.SourceFromHex(HardNumber.Substring(i + 2, 2)).toInteger).ToString() +
-                        (char)Ly.Integer.SourceFromHex(HardNumber.Substring(i, 2)).toInteger;
+                    hstr += ((char)Veltalix.Integer.SourceFromHex(HardNumber.Substring(i + 2, 2)).toInteger).ToString() +
+                        (char)Veltalix.Integer.SourceFromHex(HardNumber.Substring(i, 2)).toInteger;
                 }
             }
             else

@@ -78,7 +78,7 @@ namespace Ly.GUI
         /// <summary>Where it stands in its parent.</summary>
         public Rectangle Rectangle { get { return new Rectangle(_bounds.Location, new Size(Width, Height)); } }
 
-        public void SetBounds(int x, int y, int width, int height)
+        public virtual void SetBounds(int x, int y, int width, int height)
         {
             _bounds = new Rectangle(x, y, width, height);
             Refresh();

@@ -120,6 +120,7 @@ namespace System.Management
                     { "Index", index },
                     { "Name", @"\\.\PHYSICALDRIVE" + index },
                     { "DeviceID", @"\\.\PHYSICALDRIVE" + index },
+                    { "PNPDeviceID", name },
                     { "Model", Read(dir + "/device/model") },
                     { "Caption", Read(dir + "/device/model") },
                     { "Manufacturer", Read(dir + "/device/vendor") },

@@ -1,0 +1,148 @@
+using System;
+using System.IO;
+using System.Net;
+using System.Net.Sockets;
+using System.Reflection;
+using System.Windows.Forms;
+using ixvodex;
+using Veltalix.IO;
+using Veltalix.UI.Tiles;
+using Xunit;
+
+public class HostTests
+{
+    static int FreePort()
+    {
+        var l = new TcpListener(IPAddress.Loopback, 0);
+        l.Start();
+        int port = ((IPEndPoint)l.LocalEndpoint).Port;
+        l.Stop();
+        return port;
+    }
+
+    [Fact]
+    public void GetServerRequestGetsTheStandInsRefusalAndFalseWithoutAServer()
+    {
+        int port = FreePort();
+        var request = new Json();
+        request.Items["TransNumber"].Value = "9";
+        var response = new Json();
+        Assert.False(Pub.GetServerRequest("127.0.0.1", port, request, response));
+        var server = LicenceServer.Program.Start("127.0.0.1", port, null);
+        try
+        {
+            Assert.True(Pub.GetServerRequest("127.0.0.1", port, request, response));
+            Assert.Equal("0", response.Items["Status"].Value);
+        }
+        finally
+        {
+            server.Stop();
+        }
+    }
+
+    static T Field<T>(Form f, string name) where T : Control
+    {
+        return (T)f.Controls.Find(name, true)[0];
+    }
+
+    [Fact]
+    public void LoginAcceptsTheShippedAdminAndRefusesAWrongPassword()
+    {
+        Pub.Strings.ConnectionString = TestDatabase.NewDatabase();
+        var login = new FrmLogin();
+        login.Init();
+        Field<TextBox>(login, "txtUserName").Text = "admin";
+        Field<TextBox>(login, "txtPassword").Text = "wrong";
+        UITests.Raise(Field<Button>(login, "btnOK"), "OnClick", EventArgs.Empty);
+        Assert.NotEqual(DialogResult.OK, login.DialogResult);
+        Assert.NotEqual("", Field<Label>(login, "labMessage").Text);
+        Field<TextBox>(login, "txtPassword").Text = "admin";
+        UITests.Raise(Field<Button>(login, "btnOK"), "OnClick", EventArgs.Empty);
+        Assert.Equal(DialogResult.OK, login.DialogResult);
+        Assert.Equal("admin", login.UserName);
+    }
+
+    [Fact]
+    public void FrmPwdChangesThePasswordOnlyWithTheOldOneAndTwoEqualNewOnes()
+    {
+        Pub.Strings.ConnectionString = TestDatabase.NewDatabase();
+        var pwd = new FrmPwd();
+        pwd.Init("admin");
+        Field<TextBox>(pwd, "txtOld").Text = "admin";
+        Field<TextBox>(pwd, "txtNew").Text = "s3cret";
+        Field<TextBox>(pwd, "txtNew2").Text = "s3creT";
+        UITests.Raise(Field<Button>(pwd, "btnOK"), "OnClick", EventArgs.Empty);
+        Assert.NotEqual(DialogResult.OK, pwd.DialogResult);
+        Field<TextBox>(pwd, "txtNew2").Text = "s3cret";
+        UITests.Raise(Field<Button>(pwd, "btnOK"), "OnClick", EventArgs.Empty);
+        Assert.Equal(DialogResult.OK, pwd.DialogResult);
+        using (var admin = new Veltalix.Data.Tables.Admin.ExecutionExp(Pub.Strings.ConnectionString))
+        {
+            admin.GetDataByUserName("admin");
+            Assert.Equal("s3cret", admin.Structure.Password);
+        }
+    }
+
+    /// <summary>A FrmMain whose settings are loaded, as FrmMain_Load leaves it (behind the activation check).</summary>
+    static FrmMain LoadedMain(string folder)
+    {
+        Pub.Strings.LocalPath = folder;
+        Pub.Jsons.System = new JsonFileWithEncryption(folder + "System.json");
+        Pub.Jsons.Plug = new JsonFileWithEncryption(folder + "Plugs/Plugs.json");
+        var main = new FrmMain();
+        Set(main, "debug", new ly_Debug(new TextBox()));
+        Set(main, "gTiles", new ixvodex.GUI.TilesPanel());
+        return main;
+    }
+
+    static void Set(object o, string field, object value)
+    {
+        o.GetType().GetField(field, BindingFlags.Instance | BindingFlags.NonPublic).SetValue(o, value);
+    }
+
+    static object Call(object o, string method, params object[] args)
+    {
+        return o.GetType().GetMethod(method, BindingFlags.Instance | BindingFlags.NonPublic).Invoke(o, args);
+    }
+
+    [Fact]
+    public void TilesLyProcAnswersFromTheSettings()
+    {
+        string folder = TestDatabase.HostFolder();
+        var main = LoadedMain(folder);
+        var conn = new LyProcEventArgs(LyProcMessages.GetConnNode, "Access");
+        var dir = new LyProcEventArgs(LyProcMessages.GetRunPath, "Download");
+        var client = new LyProcEventArgs(LyProcMessages.GetClientNode, "Edition");
+        foreach (var e in new[] { conn, dir, client }) Call(main, "tiles_LyProc", main, e);
+        Assert.Equal("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" + folder + @"Data\Shop.db", conn.Value);
+        Assert.Equal(folder + @"Downloads\", dir.Value);
+        Assert.Equal("Key1", client.Value);
+    }
+
+    public class TestTile : Base
+    {
+        public string Conn;
+        public override void Init() { Conn = getConnectionVariable("Access"); }
+    }
+
+    [Fact]
+    public void TilesLoadLoadsATileListedInPlugsJson()
+    {
+        string folder = TestDatabase.HostFolder();
+        var plugs = new JsonFileWithEncryption(folder + "Plugs/Plugs.json");
+        var entry = plugs.Objects["Plugs"].Objects["Test"];
+        entry.Items["Path"].Value = typeof(TestTile).Assembly.Location;
+        entry.Items["Mud"].Value = typeof(TestTile).FullName;
+        entry.Items["Tiles"].Value = "Big";
+        entry.Items["Title"].Value = "测试磁贴";
+        plugs.SaveToFile();
+        var main = LoadedMain(folder);
+        Call(main, "TilesLoad");
+        var tiles = (ixvodex.GUI.TilesPanel)main.GetType().GetField("gTiles", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(main);
+        var tile = (Base)Assert.Single(tiles.Children);
+        Assert.Equal("Test", tile.Name);
+        Assert.Equal("测试磁贴", tile.Text);
+        Assert.Equal(Ly.GUI.Tiles.TilesTypes.Big, tile.TilesType);
+        Assert.StartsWith("Provider=Microsoft.Jet.OLEDB.4.0", (string)tile.GetType().GetField("Conn").GetValue(tile));
+    }
+}
