@@ -511,6 +511,7 @@ Partial Public Class Table
         Dim n As Integer = MyColumnSubs.Count
         MyColumnSubs.clear()
         UpdateFromColumns(MyColumns, 0)
+        UpdateObjectSize()
     End Sub
 
     Public Sub ItemSelectClear()

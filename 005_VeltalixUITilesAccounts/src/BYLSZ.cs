@@ -208,7 +208,7 @@ namespace Veltalix.UI.Tiles.Accounts
             {
                 viewTable1.PrintOutput(e.Graphics, 
                     new Point(_PageLeft, _PageTop+60), 
-                    (_PageNow - 1) * _PageRowCount, _PageRowCount, 1, false);
+                    (_PageNow - 1) * _PageRowCount, _PageRowCount, viewTable1.ColumnsWidth, false);
 
                 e.HasMorePages = true; //设定是否发生PrintPage事件 true:发生
                 _PageNow++;
@@ -217,7 +217,7 @@ namespace Veltalix.UI.Tiles.Accounts
             {
                 viewTable1.PrintOutput(e.Graphics, 
                     new Point(_PageLeft, _PageTop+60), 
-                    (_PageNow - 1) * _PageRowCount, _PageRowCount, 1, true);
+                    (_PageNow - 1) * _PageRowCount, _PageRowCount, viewTable1.ColumnsWidth, true);
                 e.HasMorePages = false;
             }
         }

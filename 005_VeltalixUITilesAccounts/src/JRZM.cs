@@ -358,13 +358,13 @@ namespace Veltalix.UI.Tiles.Accounts
 			g.DrawString("于" + _PrintTime + "打印" + " 第" + _PageNow + "页 共" + _PageCount + "页", new Font("宋体", 10.5f), Brushes.Black, _PageLeft, y + 5);
 			if (_PageNow < _PageCount)
 			{
-				dataTable1.PrintOutput(e.Graphics, new Point(_PageLeft, _PageTop + 60), (_PageNow - 1) * _PageRowCount, _PageRowCount, 1, false);
+				dataTable1.PrintOutput(e.Graphics, new Point(_PageLeft, _PageTop + 60), (_PageNow - 1) * _PageRowCount, _PageRowCount, dataTable1.ColumnsWidth, false);
 				e.HasMorePages = true;
 				_PageNow++;
 			}
 			else
 			{
-				dataTable1.PrintOutput(e.Graphics, new Point(_PageLeft, _PageTop + 60), (_PageNow - 1) * _PageRowCount, _PageRowCount, 1, true);
+				dataTable1.PrintOutput(e.Graphics, new Point(_PageLeft, _PageTop + 60), (_PageNow - 1) * _PageRowCount, _PageRowCount, dataTable1.ColumnsWidth, true);
 				e.HasMorePages = false;
 			}
 		}

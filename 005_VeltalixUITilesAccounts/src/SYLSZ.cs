@@ -164,8 +164,8 @@ namespace Veltalix.UI.Tiles.Accounts {
 
                 if (DbConn.DataReader.Read())
                 {
-                    Double Inc = Ly.String.Source(DbConn.DataReader["Incomes"].ToString()).toDouble;
-                    Double Out = Ly.String.Source(DbConn.DataReader["Outlays"].ToString()).toDouble;
+                    Double Inc = Veltalix.String.Source(DbConn.DataReader["Incomes"].ToString()).toDouble;
+                    Double Out = Veltalix.String.Source(DbConn.DataReader["Outlays"].ToString()).toDouble;
                     SumR = Inc - Out;
 
                     this.viewTable1.Rows.Add();
@@ -197,8 +197,8 @@ namespace Veltalix.UI.Tiles.Accounts {
                     t.GetDatas(DbConn.Command);
                     for (Int32 i = 0; i < t.StructureCollection.Count; i++)
                     {
-                        Double In = Ly.String.Source(t.StructureCollection[i].Income).toDouble;
-                        Double Out = Ly.String.Source(t.StructureCollection[i].Outlay).toDouble;
+                        Double In = Veltalix.String.Source(t.StructureCollection[i].Income).toDouble;
+                        Double Out = Veltalix.String.Source(t.StructureCollection[i].Outlay).toDouble;
 
                         SumR = SumR + In - Out;
                         this.viewTable1.Rows.Add();
@@ -269,13 +269,13 @@ namespace Veltalix.UI.Tiles.Accounts {
 
             if (this._PageNow < this._PageCount)
             {
-                this.viewTable1.PrintOutput(e.Graphics, new Point(_PageLeft, _PageTop + 60), ((this._PageNow - 1) * this._PageRowCount), this._PageRowCount, 1, false);
+                this.viewTable1.PrintOutput(e.Graphics, new Point(_PageLeft, _PageTop + 60), ((this._PageNow - 1) * this._PageRowCount), this._PageRowCount, this.viewTable1.ColumnsWidth, false);
                 e.HasMorePages = true;
                 this._PageNow++;
             }
             else
             {
-                this.viewTable1.PrintOutput(e.Graphics, new Point(_PageLeft, _PageTop + 60), ((this._PageNow - 1) * this._PageRowCount), this._PageRowCount, 1, true);
+                this.viewTable1.PrintOutput(e.Graphics, new Point(_PageLeft, _PageTop + 60), ((this._PageNow - 1) * this._PageRowCount), this._PageRowCount, this.viewTable1.ColumnsWidth, true);
                 e.HasMorePages = false;
             }
         }

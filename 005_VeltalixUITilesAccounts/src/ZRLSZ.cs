@@ -158,13 +158,13 @@ namespace Veltalix.UI.Tiles.Accounts
 
             if (_PageNow < _PageCount)
             {
-                viewTable1.PrintOutput(e.Graphics, new Point(_PageLeft, _PageTop + 60), (_PageNow - 1) * _PageRowCount, _PageRowCount, 1f, false);
+                viewTable1.PrintOutput(e.Graphics, new Point(_PageLeft, _PageTop + 60), (_PageNow - 1) * _PageRowCount, _PageRowCount, viewTable1.ColumnsWidth, false);
                 e.HasMorePages = true;
                 _PageNow++;
             }
             else
             {
-                viewTable1.PrintOutput(e.Graphics, new Point(_PageLeft, _PageTop + 60), (_PageNow - 1) * _PageRowCount, _PageRowCount, 1f, true);
+                viewTable1.PrintOutput(e.Graphics, new Point(_PageLeft, _PageTop + 60), (_PageNow - 1) * _PageRowCount, _PageRowCount, viewTable1.ColumnsWidth, true);
                 e.HasMorePages = false;
 
             }

@@ -14,6 +14,36 @@ public class UITests
         typeof(Control).GetMethod(method, BindingFlags.Instance | BindingFlags.NonPublic, null, new[] { e.GetType() }, null).Invoke(c, new object[] { e });
     }
 
+    /// <summary>Runs an action, closing every message box it shows; returns their captions.</summary>
+    internal static List<string> DismissingMessageBoxes(System.Action action)
+    {
+        var texts = new List<string>();
+        var timer = new Timer { Interval = 100 };
+        timer.Tick += (s, e) =>
+        {
+            foreach (Form f in Application.OpenForms.Cast<Form>().Where(f => f.GetType().Name.Contains("MessageBox")).ToList())
+            {
+                texts.Add(f.Text);
+                f.Close();
+            }
+        };
+        timer.Start();
+        try { action(); }
+        finally { timer.Stop(); }
+        return texts;
+    }
+
+    internal static object Get(object o, string field)
+    {
+        var f = o.GetType().GetField(field, BindingFlags.Instance | BindingFlags.NonPublic);
+        return f == null ? null : f.GetValue(o);
+    }
+
+    internal static object Call(object o, string method, params object[] args)
+    {
+        return o.GetType().GetMethod(method, BindingFlags.Instance | BindingFlags.NonPublic).Invoke(o, args);
+    }
+
     static Ly.GUI.Panel NewPanel(Color colour, int x, int y, int w, int h)
     {
         var p = new Ly.GUI.Panel { BackgroundColor = colour };
