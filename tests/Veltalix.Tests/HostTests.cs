@@ -1,5 +1,6 @@
 using System;
 using System.IO;
+using System.Linq;
 using System.Net;
 using System.Net.Sockets;
 using System.Reflection;
@@ -89,6 +90,7 @@ public class HostTests
         Pub.Strings.LocalPath = folder;
         Pub.Jsons.System = new JsonFileWithEncryption(folder + "System.json");
         Pub.Jsons.Plug = new JsonFileWithEncryption(folder + "Plugs/Plugs.json");
+        Pub.Jsons.System.Objects["Connection"].Items["String"].Value = TestDatabase.NewDatabase();
         var main = new FrmMain();
         Set(main, "debug", new ly_Debug(new TextBox()));
         Set(main, "gTiles", new ixvodex.GUI.TilesPanel());
@@ -139,8 +141,9 @@ public class HostTests
         var main = LoadedMain(folder);
         Call(main, "TilesLoad");
         var tiles = (ixvodex.GUI.TilesPanel)main.GetType().GetField("gTiles", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(main);
-        var tile = (Base)Assert.Single(tiles.Children);
-        Assert.Equal("Test", tile.Name);
+        Assert.Equal(new[] { "Accounts", "Test" }, tiles.Children.Select(c => c.Name));
+        Assert.IsType<Veltalix.UI.Tiles.Accounts.Main>(tiles.Children[0]);
+        var tile = (Base)tiles.Children[1];
         Assert.Equal("测试磁贴", tile.Text);
         Assert.Equal(Ly.GUI.Tiles.TilesTypes.Big, tile.TilesType);
         Assert.StartsWith("Provider=Microsoft.Jet.OLEDB.4.0", (string)tile.GetType().GetField("Conn").GetValue(tile));
