@@ -142,7 +142,7 @@ public class HostTests
         Call(main, "TilesLoad");
         var tiles = (ixvodex.GUI.TilesPanel)main.GetType().GetField("gTiles", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(main);
         Assert.Equal(new[] { "Accounts", "Test" }, tiles.Children.Select(c => c.Name));
-        Assert.IsType<Veltalix.UI.Tiles.Accounts.Main>(tiles.Children[0]);
+        Assert.Equal("Veltalix.UI.Tiles.Accounts.Main", tiles.Children[0].GetType().FullName);
         var tile = (Base)tiles.Children[1];
         Assert.Equal("测试磁贴", tile.Text);
         Assert.Equal(Ly.GUI.Tiles.TilesTypes.Big, tile.TilesType);
