@@ -3,7 +3,7 @@ using System.Windows.Forms;
 
 namespace Veltalix.UI
 {
-    /// <summary>A caption, an edit box and a description line in one row.</summary>
+    /// <summary>A caption and an edit box, with a description line under the box.</summary>
     public class EditPanel : UserControl
     {
         private readonly System.Windows.Forms.Label _caption = new System.Windows.Forms.Label { AutoSize = true };
@@ -52,7 +52,7 @@ namespace Veltalix.UI
             set { _editBoxWidth = value; LayoutRow(); }
         }
 
-        /// <summary>The edit box fills the row between the caption and the description.</summary>
+        /// <summary>The edit box fills the row after the caption.</summary>
         public bool AutoEditBoxWidth
         {
             get { return _autoEditBoxWidth; }
@@ -69,9 +69,9 @@ namespace Veltalix.UI
         {
             _caption.Location = new Point(0, 4);
             int left = _caption.PreferredWidth + 2;
-            int width = _autoEditBoxWidth ? Width - left - _description.PreferredWidth - 4 : _editBoxWidth;
+            int width = _autoEditBoxWidth ? Width - left : _editBoxWidth;
             _edit.SetBounds(left, 0, System.Math.Max(width, 20), 21);
-            _description.Location = new Point(_edit.Right + 4, 4);
+            _description.Location = new Point(left, 22);
         }
     }
 }

@@ -14,22 +14,26 @@ public class UITests
         typeof(Control).GetMethod(method, BindingFlags.Instance | BindingFlags.NonPublic, null, new[] { e.GetType() }, null).Invoke(c, new object[] { e });
     }
 
-    /// <summary>Runs an action, closing every message box it shows; returns their captions.</summary>
-    internal static List<string> DismissingMessageBoxes(System.Action action)
+    /// <summary>Runs an action, handing each modal form it shows to handle once.</summary>
+    internal static void OnModal(System.Action action, System.Action<Form> handle)
     {
-        var texts = new List<string>();
+        var seen = new HashSet<Form>();
         var timer = new Timer { Interval = 100 };
         timer.Tick += (s, e) =>
         {
-            foreach (Form f in Application.OpenForms.Cast<Form>().Where(f => f.GetType().Name.Contains("MessageBox")).ToList())
-            {
-                texts.Add(f.Text);
-                f.Close();
-            }
+            foreach (Form f in Application.OpenForms.Cast<Form>().Where(f => f.Modal && seen.Add(f)).ToList())
+                handle(f);
         };
         timer.Start();
         try { action(); }
         finally { timer.Stop(); }
+    }
+
+    /// <summary>Runs an action, closing every message box it shows; returns their captions.</summary>
+    internal static List<string> DismissingMessageBoxes(System.Action action)
+    {
+        var texts = new List<string>();
+        OnModal(action, f => { texts.Add(f.Text); f.Close(); });
         return texts;
     }
 
