@@ -181,7 +181,7 @@ namespace Veltalix.UI.Tiles.Ticket
                     Row = this.DataTable.ViewTable.Rows[this.DataTable.ViewTable.Rows.Count - 1];
 
                     Row["Name"].Value = P.StructureCollection[i].Name;
-                    Row["Belong"].Value = P.StructureCollection[i].get_Properties("BelongName");
+                    Row["Belong"].Value = P.StructureCollection[i]["BelongName"];
                     Row["Unit"].Value = P.StructureCollection[i].Unit;
                     Row["Price"].Value = ((Veltalix.Double)P.StructureCollection[i].Price).toMoney;
                     Row["Stock"].ValueAsDouble = P.StructureCollection[i].Stock;

@@ -8,7 +8,6 @@ using Veltalix.Data.Tables;
 using Veltalix.UI.Tiles;
 using Veltalix.UI.Table;
 using Veltalix.UI.Ticket;
-using Veltalix.GUI;
 using WELVIREL.Word;
 
 namespace Veltalix.UI.Tiles.Ticket
@@ -102,7 +101,7 @@ namespace Veltalix.UI.Tiles.Ticket
 
 				if (id != 0)
 				{
-					using (ProductStock.Execution exec = new ProductStock.Execution(this.ConnStr))
+					using (Veltalix.Data.Tables.ProductStock.Execution exec = new Veltalix.Data.Tables.ProductStock.Execution(this.ConnStr))
 					{
 						exec.Structure.Date = Time.Source(this.txtDateTimePicker.Value).toCommonFormatDateString;
 						exec.Structure.In = row["Amount"].ValueAsDouble;
@@ -115,7 +114,7 @@ namespace Veltalix.UI.Tiles.Ticket
 						exec.Structure.UserName = "管理员";
 						exec.Add();
 					}
-					using (Product.ExecutionExp exp = new Product.ExecutionExp(this.ConnStr))
+					using (Veltalix.Data.Tables.Product.ExecutionExp exp = new Veltalix.Data.Tables.Product.ExecutionExp(this.ConnStr))
 					{
 						exp.StockRecalculatedByID(id);
 					}
@@ -146,7 +145,7 @@ namespace Veltalix.UI.Tiles.Ticket
 			double cash = String.Source(txtCash.Text.Trim()).toDouble;
 			if (total_final != cash)
 			{
-				using (ClientAccounts.Execution exec = new ClientAccounts.Execution(this.ConnStr))
+				using (Veltalix.Data.Tables.ClientAccounts.Execution exec = new Veltalix.Data.Tables.ClientAccounts.Execution(this.ConnStr))
 				{
 					exec.Structure.ClientID = ClientID;
 					exec.Structure.Date = Time.Source(this.txtDateTimePicker.Value).toCommonFormatDateString;
@@ -166,7 +165,7 @@ namespace Veltalix.UI.Tiles.Ticket
 					exec.Structure.Time = Time.Now.toCommonFormatString;
 					exec.Add();
 				}
-				using (Client.ExecutionExp exec = new Client.ExecutionExp(this.ConnStr))
+				using (Veltalix.Data.Tables.Client.ExecutionExp exec = new Veltalix.Data.Tables.Client.ExecutionExp(this.ConnStr))
 				{
 					exec.PayablesRecalculatedByID(ClientID);
 				}
@@ -195,7 +194,7 @@ namespace Veltalix.UI.Tiles.Ticket
 			double cash = String.Source(txtCash.Text.Trim()).toDouble;
 			if (cash != 0d)
 			{
-				using (Accounts.ExecutionExp exec = new Accounts.ExecutionExp(this.ConnStr))
+				using (Veltalix.Data.Tables.Accounts.ExecutionExp exec = new Veltalix.Data.Tables.Accounts.ExecutionExp(this.ConnStr))
 				{
 					exec.Structure.Category = "主营业务收入";
 					exec.Structure.Date = Time.Source(this.txtDateTimePicker.Value).toCommonFormatDateString;

@@ -139,9 +139,9 @@ Partial Public Class Table
             If MyColumns(i).IsMoney AndAlso MyHeadsHeight < HeadUnitHeight + 15 Then MyHeadsHeight = HeadUnitHeight + 15
         Next
         MyHScroll.Loaction = New Point(0, Me.Height - ScrollSize)
-        MyHScroll.Size = New Size(Me.Width - ScrollSize, ScrollSize)
+        MyHScroll.Size = New Size(Math.Max(Me.Width - ScrollSize, 1), ScrollSize)
         MyVScroll.Loaction = New Point(Me.Width - ScrollSize, MyHeadsHeight)
-        MyVScroll.Size = New Size(ScrollSize, Me.Height - ScrollSize - MyHeadsHeight)
+        MyVScroll.Size = New Size(ScrollSize, Math.Max(Me.Height - ScrollSize - MyHeadsHeight, 1))
         Dim BodyHeight As Integer = Me.Height - MyHeadsHeight - ScrollSize
         If StatisticsVisiable Then BodyHeight -= UnitHeight
         MyTableRect = New Rectangle(0, MyHeadsHeight, Me.Width - ScrollSize, Math.Max(BodyHeight, 0))

@@ -1,7 +1,6 @@
 using System;
 using System.Windows.Forms;
 using Veltalix;
-using Veltalix.GUI;
 using Veltalix.UI.Table;
 using Veltalix.UI.Ticket;
 using Veltalix.Data;
@@ -40,7 +39,7 @@ namespace Veltalix.UI.Tiles.Purchase
             DataTable.Rows.Add();
             OnBaseFillNewRow();
             OnBaseStatistics();
-            DataTable.ItemSelect("Number", DataTable.Rows.Count - 1, TableEventArgs.EventFromType.KeyDown);
+            DataTable.ItemSelect("Number", DataTable.Rows.Count - 1, TableEventArgs.EventFromType.KeyPress);
         }
 
         /// <summary>
@@ -182,7 +181,7 @@ namespace Veltalix.UI.Tiles.Purchase
                     DataTable.ViewTable.Rows.Add();
                     Row r = DataTable.ViewTable.Rows[DataTable.ViewTable.Rows.Count - 1];
                     r["Name"].Value = product.StructureCollection[i].Name;
-                    r["Belong"].Value = product.StructureCollection[i].get_Properties("BelongName");
+                    r["Belong"].Value = product.StructureCollection[i]["BelongName"];
                     r["Unit"].Value = product.StructureCollection[i].Unit;
                     r["Price"].ValueAsDouble = product.StructureCollection[i].PurchasePrice;
                     r["Stock"].ValueAsDouble = product.StructureCollection[i].Stock;
@@ -203,7 +202,7 @@ namespace Veltalix.UI.Tiles.Purchase
                 db.setConn(ConnStr);
                 long iClientID = ClientID;
                 string iProductName = new ClassAccessValue(ProductName).Value;
-                db.NewCmd("select Top 5 [Sell].*,[SellList].[Date] from [Sell],[SellList] where [Sell].[SellCode]=[SellList].[Code] and ClientID=" + iClientID + " and ProductName=" + iProductName + " and ([Sell].[SellCode] like 'JH-%' or [Sell].[SellCode] like 'JH-%') order by [Sell].[ID] desc");
+                db.NewCmd("select Top 5 [Sell].*,[SellList].[Date] from [Sell],[SellList] where [Sell].[SellCode]=[SellList].[Code] and ClientID=" + iClientID + " and ProductName=" + iProductName + " and ([Sell].[SellCode] like 'JH-%' or [Sell].[SellCode] like 'JT-%') order by [Sell].[ID] desc");
                 db.ExecuteReader();
                 while (db.DataReader.Read())
                 {
@@ -237,7 +236,7 @@ namespace Veltalix.UI.Tiles.Purchase
                             UpdateProductName(strValue);
                             if (DataTable.ViewTable.Rows.Count > 0)
                             {
-                                DataTable.ViewTable.ItemSelect(0, 0, TableEventArgs.EventFromType.KeyDown);
+                                DataTable.ViewTable.ItemSelect(0, 0, TableEventArgs.EventFromType.KeyPress);
                             }
                             DataTable.ViewTable.Refresh();
                             DataTable.ViewTable.Width = DataTable.ViewTable.ColumnsWidth + 17;

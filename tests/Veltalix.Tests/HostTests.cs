@@ -141,9 +141,9 @@ public class HostTests
         var main = LoadedMain(folder);
         Call(main, "TilesLoad");
         var tiles = (ixvodex.GUI.TilesPanel)main.GetType().GetField("gTiles", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(main);
-        Assert.Equal(new[] { "Accounts", "Dealer", "Client", "Test" }, tiles.Children.Select(c => c.Name));
-        Assert.Equal("Veltalix.UI.Tiles.Accounts.Main", tiles.Children[0].GetType().FullName);
-        var tile = (Base)tiles.Children[3];
+        Assert.Equal(new[] { "Ticket", "Purchase", "Accounts", "Dealer", "Client", "Test" }, tiles.Children.Select(c => c.Name));
+        Assert.Equal("Veltalix.UI.Tiles.Accounts.Main", tiles.Children[2].GetType().FullName);
+        var tile = (Base)tiles.Children[5];
         Assert.Equal("测试磁贴", tile.Text);
         Assert.Equal(Ly.GUI.Tiles.TilesTypes.Big, tile.TilesType);
         Assert.StartsWith("Provider=Microsoft.Jet.OLEDB.4.0", (string)tile.GetType().GetField("Conn").GetValue(tile));
