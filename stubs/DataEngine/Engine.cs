@@ -25,8 +25,6 @@ namespace DataEngine
 
         public string ConnectionString { get; private set; }
 
-        public ConnectionState State { get { return Inner.State; } }
-
         public void Open() { Inner.Open(); }
 
         public void Close() { Inner.Close(); }
@@ -98,8 +96,6 @@ namespace DataEngine
         public bool Read() { return _inner.Read(); }
 
         public object this[string name] { get { return _inner[name]; } }
-
-        public object this[int index] { get { return _inner[index]; } }
 
         public bool IsClosed { get { return _inner.IsClosed; } }
 

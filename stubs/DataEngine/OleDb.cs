@@ -77,8 +77,6 @@ namespace System.Data.OleDb
 
         internal OleDbParameterCollection(Mono.Data.Sqlite.SqliteCommand cmd) { _cmd = cmd; }
 
-        public int Count { get { return _cmd.Parameters.Count; } }
-
         public void AddWithValue(string name, object value)
         {
             _cmd.Parameters.AddWithValue(name, value);

@@ -46,7 +46,6 @@ namespace Veltalix.UI.Ticket
         {
             PageLeft = 20;
             PageWidth = 780;
-            RowCount = 10;
             PageCount = 1;
             Size = new Size(860, 700);
             StartPosition = FormStartPosition.CenterScreen;
@@ -64,7 +63,7 @@ namespace Veltalix.UI.Ticket
         public int PageWidth { get; set; }
         public int PageCount { get; set; }
         /// <summary>每页的表格行数</summary>
-        public int RowCount { get; set; }
+        private const int RowCount = 10;
 
         /// <summary>准备预览：程序目录(localPath)和单据类型</summary>
         public void Init(string localPath, string type)
@@ -80,7 +79,7 @@ namespace Veltalix.UI.Ticket
         }
 
         /// <summary>一页的图像</summary>
-        public Bitmap RenderPage(int page)
+        private Bitmap RenderPage(int page)
         {
             var bmp = new Bitmap(PageWidth, _pageHeight);
             using (Graphics g = Graphics.FromImage(bmp))

@@ -147,9 +147,6 @@ namespace Veltalix.UI.Tiles
 
         public MudCollection Muds { get; private set; }
 
-        /// <summary>The index of the screen shown, -1 before any.</summary>
-        public int SelectedIndex { get; private set; } = -1;
-
         private void AddButton(Mud mud, int index)
         {
             var b = new Button
@@ -170,7 +167,6 @@ namespace Veltalix.UI.Tiles
             c.Dock = DockStyle.Fill;
             _body.Controls.Add(c);
             c.Visible = true;
-            SelectedIndex = index;
             for (int i = 0; i < Muds.Count; i++)
                 _list.Controls[i].BackColor = i == index ? Color.LightSkyBlue : SystemColors.Control;
         }
