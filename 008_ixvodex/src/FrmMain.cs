@@ -66,6 +66,7 @@ namespace ixvodex
             }
             catch (Exception) { }
             //关所当前程序
+            FormClosing -= FrmMain_FormClosing;
             Application.Exit();
             Environment.Exit(0);
         }

@@ -13,6 +13,7 @@ namespace ixvodex
         public ly_Debug(TextBox box)
         {
             _box = box;
+            _box.ForeColor = System.Drawing.Color.LightGreen;
         }
 
         /// <summary>是否输出</summary>

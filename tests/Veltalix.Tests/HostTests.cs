@@ -3,6 +3,7 @@ using System.IO;
 using System.Linq;
 using System.Net;
 using System.Net.Sockets;
+using System.Diagnostics;
 using System.Reflection;
 using System.Windows.Forms;
 using ixvodex;
@@ -147,5 +148,51 @@ public class HostTests
         Assert.Equal("测试磁贴", tile.Text);
         Assert.Equal(Ly.GUI.Tiles.TilesTypes.Big, tile.TilesType);
         Assert.StartsWith("Provider=Microsoft.Jet.OLEDB.4.0", (string)tile.GetType().GetField("Conn").GetValue(tile));
+    }
+
+    [Fact]
+    public void DisposingTheTilesPanelAsFormClosingDoesDisposesEveryScreenShownOrNot()
+    {
+        // Left to Mono's finalizers, a list screen's ToolStripTextBox throws from GDI+ as the process ends.
+        var main = LoadedMain(TestDatabase.HostFolder());
+        Call(main, "TilesLoad");
+        var tiles = (ixvodex.GUI.TilesPanel)main.GetType().GetField("gTiles", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(main);
+        var screens = tiles.Children.Cast<Base>().SelectMany(t => t.MainPanel.Muds).Select(m => m.Control).ToList();
+        Assert.Equal(10, screens.Count);
+        tiles.Dispose();
+        Assert.All(screens, c => Assert.True(c.IsDisposed));
+    }
+
+    [Fact]
+    public async System.Threading.Tasks.Task ClosingTheMainWindowWithTilesLoadedEndsTheProgramWithZeroAndNoException()
+    {
+        // FrmMain_FormClosing ends the process, so a child program in a copy of the host's folder runs the real
+        // FrmMain: behind its activation check (its timer stopped) it loads the tiles, then the window is closed.
+        string folder = TestDatabase.HostFolder();
+        const string source = @"
+using System.Reflection; using System.Windows.Forms; using ixvodex;
+static class CloseMain { [System.STAThread] static void Main(string[] a) {
+  var f = new FrmMain(); var flags = BindingFlags.Instance | BindingFlags.NonPublic;
+  f.Shown += (s, e) => {
+    ((Timer)typeof(FrmMain).GetField(""timer1"", flags).GetValue(f)).Stop();
+    Pub.Jsons.System.Objects[""Connection""].Items[""String""].Value = a[0];
+    typeof(FrmMain).GetMethod(""TilesLoad"", flags).Invoke(f, null);
+    f.Close(); };
+  Application.Run(f); System.Environment.Exit(2); } }";
+        var options = new System.CodeDom.Compiler.CompilerParameters(
+            new[] { "System.dll", "System.Windows.Forms.dll", folder + "ixvodex.exe", folder + "Veltalix.IO.dll" }, folder + "CloseMain.exe")
+        { GenerateExecutable = true };
+        var built = new Microsoft.CSharp.CSharpCodeProvider().CompileAssemblyFromSource(options, source);
+        Assert.False(built.Errors.HasErrors);
+        var start = new ProcessStartInfo("mono", "CloseMain.exe \"" + TestDatabase.NewDatabase() + "\"")
+        { WorkingDirectory = folder, UseShellExecute = false, RedirectStandardOutput = true, RedirectStandardError = true };
+        using (var child = Process.Start(start))
+        {
+            var error = child.StandardError.ReadToEndAsync();
+            string output = child.StandardOutput.ReadToEnd();
+            Assert.True(child.WaitForExit(60000));
+            Assert.Equal(0, child.ExitCode);
+            Assert.DoesNotContain("Exception", output + await error);
+        }
     }
 }

@@ -63,6 +63,15 @@ namespace Veltalix.UI.Tiles
 
         public virtual void Destroy() { }
 
+        /// <summary>Ends the tile with its host's TilesPanel: Destroy, then every screen, shown or not.</summary>
+        public override void Dispose()
+        {
+            base.Dispose();
+            Destroy();
+            foreach (MainPanel.Mud m in MainPanel.Muds) m.Control.Dispose();
+            MainPanel.Dispose();
+        }
+
         protected virtual Color getTilesBackgroundColor()
         {
             return Color.SteelBlue;
