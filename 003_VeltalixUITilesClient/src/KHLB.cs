@@ -23,6 +23,8 @@ namespace Veltalix.UI.Tiles.Client
 
         public KHLB()
         {
+            Size = new Size(886, 533); // before the grid is anchored in it
+            txtKey.TextBox.MinimumSize = new Size(160, 0); // Mono lays a ToolStripTextBox out at its box's preferred width
             toolStrip1.Items.AddRange(new ToolStripItem[] { new ToolStripLabel("关键字:"), txtKey, btnSearch, new ToolStripSeparator(), btnSettle });
             viewTable1.Location = new Point(3, 30);
             viewTable1.Size = new Size(880, 500);
@@ -60,6 +62,7 @@ namespace Veltalix.UI.Tiles.Client
         private void LoadData()
         {
             viewTable1.Rows.Clear();
+            viewTable1.ItemSelectClear();
             viewTable1.Statistics["Payables"].ValueAsDouble = 0;
             using (Veltalix.Data.Tables.Client.ExecutionExp exp = new Veltalix.Data.Tables.Client.ExecutionExp(ConnStr))
             {

@@ -24,6 +24,8 @@ namespace Veltalix.UI.Tiles.Dealer
 
 		public SHLB()
 		{
+			Size = new Size(886, 533); // before the grid is anchored in it
+			txtKey.TextBox.MinimumSize = new Size(160, 0); // Mono lays a ToolStripTextBox out at its box's preferred width
 			toolStrip1.Items.AddRange(new ToolStripItem[] { new ToolStripLabel("关键字:"), txtKey, btnSearch, new ToolStripSeparator(), btnAdd, btnEdit });
 			viewTable1.Location = new Point(3, 30);
 			viewTable1.Size = new Size(880, 500);
@@ -62,6 +64,7 @@ namespace Veltalix.UI.Tiles.Dealer
 		private void LoadData()
 		{
 			viewTable1.Rows.Clear();
+			viewTable1.ItemSelectClear();
 			viewTable1.Statistics["Payables"].ValueAsDouble = 0;
 			using (Veltalix.Data.Tables.Dealer.ExecutionExp exp = new Veltalix.Data.Tables.Dealer.ExecutionExp(ConnStr))
 			{

@@ -66,6 +66,44 @@ public class ClientDealerTests
         Assert.Equal("Leaf Co", Assert.Single(grid.Rows)["Name"].Value);
     }
 
+    /// <summary>Row 3 chosen, then a search that leaves one row: the button opens nothing until a row is chosen again.</summary>
+    static string AfterASearchThatShrinksTheList(UserControl screen, string key, string button, Func<Form, string> shown)
+    {
+        var grid = (ViewTable)UITests.Get(screen, "viewTable1");
+        grid.ItemSelect("Name", 2);
+        ((ToolStripTextBox)UITests.Get(screen, "txtKey")).Text = key;
+        ((ToolStripButton)UITests.Get(screen, "btnSearch")).PerformClick();
+        Assert.Single(grid.Rows);
+        var opened = new System.Collections.Generic.List<string>();
+        Action click = () => ((ToolStripButton)UITests.Get(screen, button)).PerformClick();
+        UITests.OnModal(click, f => { opened.Add(shown(f)); f.DialogResult = DialogResult.Cancel; });
+        Assert.Empty(opened);
+        grid.ItemSelect("Name", 0);
+        UITests.OnModal(click, f => { opened.Add(shown(f)); f.DialogResult = DialogResult.Cancel; });
+        return Assert.Single(opened);
+    }
+
+    [Fact]
+    public void SHLBsEditAfterASearchOpensOnlyARowChosenSince()
+    {
+        string conn = TestDatabase.NewDatabase();
+        using (var d = new Veltalix.Data.Tables.Dealer.ExecutionExp(conn))
+            foreach (string name in new[] { "Ash Co", "Birch Co", "Cedar Co" }) { d.Structure.Name = name; d.Add(); }
+        var screen = new SHLB { ConnStr = conn };
+        screen.Init();
+        Assert.Equal("Birch Co", AfterASearchThatShrinksTheList(screen, "birch", "btnEdit", f => ((EditPanel)UITests.Get(f, "editPanel1")).Text));
+    }
+
+    [Fact]
+    public void KHLBsSettleAfterASearchOpensOnlyARowChosenSince()
+    {
+        string conn = TestDatabase.NewDatabase();
+        foreach (string name in new[] { "Li", "Sun", "Zhao" }) ClientOwing(conn, name, 5);
+        var screen = new KHLB { ConnStr = conn };
+        screen.Init();
+        Assert.Equal("Sun", AfterASearchThatShrinksTheList(screen, "sun", "btnSettle", f => ((Label)UITests.Get(f, "label2")).Text));
+    }
+
     static long ClientOwing(string conn, string name, double owed)
     {
         using (var c = new Veltalix.Data.Tables.Client.ExecutionExp(conn))

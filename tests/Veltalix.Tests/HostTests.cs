@@ -151,6 +151,37 @@ public class HostTests
     }
 
     [Fact]
+    public void EveryTilesScreenHoldsItsGridsInsideItAsTheHostShowsItAndAfterAResize()
+    {
+        var main = LoadedMain(TestDatabase.HostFolder());
+        Pub.Jsons.Session.Object.Items["Login"].Value = "admin";
+        main.ClientSize = new System.Drawing.Size(1148, 713);
+        // The real window shown, its message loop run as the host's is; LoadedMain stands in for its Load.
+        main.Load -= (EventHandler)Delegate.CreateDelegate(typeof(EventHandler), main, "FrmMain_Load");
+        main.Show();
+        Application.DoEvents();
+        Call(main, "TilesLoad");
+        var tiles = (ixvodex.GUI.TilesPanel)main.GetType().GetField("gTiles", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(main);
+        foreach (Base tile in tiles.Children)
+        {
+            Call(main, "bTiles_Click", tile, null);
+            Application.DoEvents();
+            for (int i = 0; i < tile.MainPanel.Muds.Count; i++)
+            {
+                tile.MainPanel.MudSelect(i);
+                foreach (var size in new[] { new System.Drawing.Size(1148, 713), new System.Drawing.Size(984, 611) })
+                {
+                    main.ClientSize = size;
+                    Control screen = tile.MainPanel.Muds[i].Control;
+                    Assert.Equal(size.Height, screen.Height);
+                    foreach (Control grid in screen.Controls.OfType<Veltalix.UI.Table.Table>())
+                        Assert.True(screen.ClientRectangle.Contains(grid.Bounds), tile.Name + " " + i + ": " + grid.Bounds + " in " + screen.Size);
+                }
+            }
+        }
+    }
+
+    [Fact]
     public void DisposingTheTilesPanelAsFormClosingDoesDisposesEveryScreenShownOrNot()
     {
         // Left to Mono's finalizers, a list screen's ToolStripTextBox throws from GDI+ as the process ends.

@@ -141,6 +141,7 @@ namespace Veltalix.UI.Tiles
         public MainPanel(Base tile)
         {
             _tile = tile;
+            Size = new Size(1148, 713); // the host's panel, before screens are docked and anchored in it
             Muds = new MudCollection(this);
             _body.Dock = DockStyle.Fill;
             _list.Dock = DockStyle.Left;
