@@ -152,6 +152,30 @@ public class TicketTests
     }
 
     [Fact]
+    public void HistoryListsJustTheTicketsAndNeitherNewNorReopenLeavesTheClientListOpen()
+    {
+        string conn = TestDatabase.NewDatabase();
+        var t = NewTicket<PTTicket>(conn);
+        Header(t, "Zhang", "");
+        Click(t, "toolSave");
+        string code = Code(t);
+        var clients = Part<DataTableView>(t, "ClientDataTableView");
+        Click(t, "toolNew");
+        Assert.False(clients.Visible);
+        string[] listed = null;
+        UITests.OnModal(() => Click(t, "toolHistory"), f =>
+        {
+            var list = f.Controls.OfType<ViewTable>().Single();
+            listed = list.Rows.Select(r => r["Code"].Value).ToArray();
+            list.ItemSelect(0, 0);
+            f.DialogResult = DialogResult.OK;
+        });
+        Assert.Equal(new[] { code }, listed);
+        Assert.Equal("Zhang", Part<TextBox>(t, "txtClientName").Text);
+        Assert.False(clients.Visible);
+    }
+
+    [Fact]
     public void GetNewCodeSkipsCodesAlreadyInSellList()
     {
         string conn = TestDatabase.NewDatabase();

@@ -60,6 +60,7 @@ namespace Veltalix.UI.Ticket
             Controls.Add(head);
             Controls.Add(toolStrip);
             Size = new Size(1000, 600);
+            BackColor = Color.White;
 
             toolNew.Click += (s, e) => OnBaseAddNewReceipt();
             toolHistory.Click += (s, e) => OnBaseHistory();
@@ -107,6 +108,7 @@ namespace Veltalix.UI.Ticket
             ClientDataTableView.View.Columns.Add("Payables", "应收款", 80, HorizontalAlignment.Right);
             OnBaseViewLoad();
             ClientDataTableView.View.UpdateColumns();
+            ClientDataTableView.View.Width = ClientDataTableView.View.ColumnsWidth + 17;
             DataTable.Columns.clear();
             OnBaseDataTableColumnsInit();
             DataTable.UpdateColumns();
@@ -159,6 +161,7 @@ namespace Veltalix.UI.Ticket
                 view.Columns.Add("Status", "状态", 70);
                 view.UpdateColumns();
                 view.StatisticsVisiable = false;
+                view.Rows.Clear();
                 list.GetDatas();
                 foreach (var t in list.StructureCollection.Cast<Veltalix.Data.Tables.SellList.Structure>().Where(t => t.Code.StartsWith(type + "-")).Reverse())
                 {
@@ -185,10 +188,12 @@ namespace Veltalix.UI.Ticket
                 EditMode();
                 txtTicketNumber.Text = t.Code;
                 txtDateTimePicker.Value = DateTime.Parse(t.Date);
+                _showingClient = true;
                 txtClientName.Text = txtClientTel.Text = txtClientAddress.Text = "";
                 ClientID = (long)t.ClientID;
                 string name = ClientNameOf(ClientID);
                 if (name != "") BaseShowClient(name);
+                _showingClient = false;
                 OnBaseSellLoad(code);
                 txtTotalFinal.Text = Veltalix.Double.Source(t.TotalFinal).toMoney;
                 txtAccountsBefore.Text = Veltalix.Double.Source(t.AccountsBefore).toMoney;
@@ -227,6 +232,7 @@ namespace Veltalix.UI.Ticket
         private void txtClientName_TextChanged(object sender, EventArgs e)
         {
             if (_showingClient || txtClientName.ReadOnly) return;
+            if (txtClientName.Text.Trim() == "") { ClientDataTableView.Visible = false; return; }
             OnBaseUpdateClient();
             ClientDataTableView.Location = new Point(txtClientName.Parent.Left + txtClientName.Left, txtClientName.Parent.Top + txtClientName.Bottom);
             ClientDataTableView.Visible = ClientDataTableView.View.Rows.Count > 0;
