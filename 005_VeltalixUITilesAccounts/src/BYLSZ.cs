@@ -138,6 +138,7 @@ namespace Veltalix.UI.Tiles.Accounts
             //----------------------------------------------
 
             Statistics();
+            viewTable1.Invalidate();
         }
 
         private void Statistics()

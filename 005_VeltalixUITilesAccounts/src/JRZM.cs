@@ -149,6 +149,7 @@ namespace Veltalix.UI.Tiles.Accounts
 						dataTable1.Rows[n].ReadOnly = true;
 					}
 				}
+				Statistics();
 				dataTable1.ItemSelect(0, 0);
 
 				if (dataTable1.ReadOnly == false)

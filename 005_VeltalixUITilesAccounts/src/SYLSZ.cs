@@ -219,6 +219,7 @@ namespace Veltalix.UI.Tiles.Accounts {
             #endregion
 
             this.Statistics();
+            this.viewTable1.Invalidate();
         }
 
         private void Statistics() {    // 小记

@@ -103,6 +103,7 @@ namespace Veltalix.UI.Tiles.Accounts
                 }
             }
             Statistics();
+            viewTable1.Invalidate();
         }
         private void Statistics() 
         {

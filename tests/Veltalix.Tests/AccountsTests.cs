@@ -115,6 +115,21 @@ public class AccountsTests
     }
 
     [Fact]
+    public void JRZMsTotalsAreThoseOfTheListedRowsOnAStartAndAfterDone()
+    {
+        List<Tuple<string, string, double>> rows;
+        var screen = Screen<JRZM>(Ledger(out rows));
+        var grid = (DataTable)Grid(screen);
+        Assert.Equal(2.5, grid.Statistics["Outlay"].ValueAsDouble);
+        UITests.Call(screen, "toolStripButton1_Click", null, EventArgs.Empty);   // 编辑
+        Edit(grid, "Income", grid.Rows.Count - 1, "5");                          // no category: not saved
+        UITests.DismissingMessageBoxes(() => UITests.Call(screen, "toolStripButton8_Click", null, EventArgs.Empty));   // 完成
+        Assert.Equal(2, grid.Rows.Count);
+        Assert.Equal(0, grid.Statistics["Income"].ValueAsDouble);
+        Assert.Equal(2.5, grid.Statistics["Outlay"].ValueAsDouble);
+    }
+
+    [Fact]
     public void JRZMOffersTheCategoriesOfAccountsCategory()
     {
         List<Tuple<string, string, double>> rows;
