@@ -6,7 +6,7 @@ namespace Veltalix.Data
     {
         public WebSQLClient()
         {
-            string codebase = getPath().Substring(8);
+            string codebase = new System.Uri(getPath()).LocalPath;
             string newPath = Directory.GetParent(codebase).ToString();
             newPath = Directory.GetParent(newPath).ToString();
             newPath = newPath + "\\Conn.ini";

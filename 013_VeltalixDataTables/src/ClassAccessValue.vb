@@ -28,7 +28,7 @@ Public Class ClassAccessValue
         Get
             ' Doubles quotes and wraps [ and ] so LIKE matches them as literal characters. No
             ' outer quotes are added.
-            Return MyValue.Replace("'", "''").Replace("[", "[[]").Replace("]", "[]]")
+            Return System.Text.RegularExpressions.Regex.Replace(MyValue.Replace("'", "''"), "[\[\]]", "[$0]")
         End Get
     End Property
 

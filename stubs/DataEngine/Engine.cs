@@ -54,6 +54,8 @@ namespace DataEngine
     public abstract class EngineCommand : IDisposable
     {
         static readonly Regex Top = new Regex(@"^\s*select\s+top\s+(\d+)\s+", RegexOptions.IgnoreCase);
+        static readonly Regex LikePattern = new Regex(@"\blike\s+'(?:[^']|'')*'", RegexOptions.IgnoreCase);
+        static readonly Regex OneCharacterGroup = new Regex(@"\[(.)\]");
 
         internal readonly SqliteCommand Inner = new SqliteCommand();
 
@@ -61,9 +63,13 @@ namespace DataEngine
 
         protected abstract EngineConnection EngineConnection { get; }
 
-        /// <summary>SQLite has no TOP n: it becomes LIMIT n.</summary>
+        /// <summary>
+        /// SQLite has no TOP n: it becomes LIMIT n. Nor has its LIKE Jet's character groups: a group of one
+        /// character in a LIKE pattern, as Jet's escapes of [ and ] ("[[]", "[]]"), becomes that character.
+        /// </summary>
         public static string Translate(string sql)
         {
+            sql = LikePattern.Replace(sql, like => OneCharacterGroup.Replace(like.Value, "$1"));
             Match m = Top.Match(sql);
             return m.Success ? "select " + sql.Substring(m.Length) + " limit " + m.Groups[1].Value : sql;
         }

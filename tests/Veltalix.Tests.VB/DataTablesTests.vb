@@ -67,6 +67,17 @@ Public Class DataTablesTests
     End Sub
 
     <Fact>
+    Public Sub ProductSearchTakesBracketsInTheKeyAsThemselves()
+        Dim conn As String = NewDatabase()
+        Using p As New Product.ExecutionExp(conn)
+            p.Structure.Name = "圆珠笔 [蓝]" : p.Structure.Belong = 1 : p.Add()
+            p.Structure.Name = "圆珠笔 蓝" : p.Structure.Belong = 1 : p.Add()
+            p.GetDatasByKey("[蓝]")
+            Assert.Equal("圆珠笔 [蓝]", Assert.Single(p.StructureCollection).Name)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub StockAndPayablesAreRecalculatedFromTheirLedgers()
         Dim conn As String = NewDatabase()
         Using p As New Product.ExecutionExp(conn), s As New ProductStock.Execution(conn)

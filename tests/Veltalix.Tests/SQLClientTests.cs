@@ -17,12 +17,11 @@ public class SQLClientTests
             db.AddParameter("@Text", "it's kept", SqlDbType.NVarChar, 50);
             db.ExecuteNonQuery();
         }
-        // WebSQLClient reads its connection string from Conn.ini in the folder above its assembly's,
-        // found from the code base with its "file:///" cut off, so relative to the root here.
+        // WebSQLClient reads its connection string from Conn.ini in the folder above its assembly's, from any current folder.
         string dll = typeof(WebSQLClient).Assembly.Location;
         File.WriteAllText(Path.Combine(Path.GetDirectoryName(Path.GetDirectoryName(dll)), "Conn.ini"), serverString);
         string cwd = Environment.CurrentDirectory;
-        Environment.CurrentDirectory = "/";
+        Environment.CurrentDirectory = Path.GetTempPath();
         try
         {
             using (var web = new WebSQLClient())
