@@ -18,7 +18,7 @@ namespace Veltalix.Data
         {
             get
             {
-                return gValue.Replace("'", "''").Replace("[", "[[]").Replace("]", "[]]");
+                return System.Text.RegularExpressions.Regex.Replace(gValue.Replace("'", "''"), @"[\[\]]", "[$0]");
             }
         }
     }

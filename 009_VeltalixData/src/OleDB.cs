@@ -82,7 +82,8 @@ namespace Veltalix.Data
         public void ExecuteReader()
         {
             Conn.Open();
-            Reader = SQLCmd.ExecuteReader(CommandBehavior.CloseConnection);
+            try { Reader = SQLCmd.ExecuteReader(CommandBehavior.CloseConnection); }
+            catch { Conn.Close(); throw; }
         }
         /// <summary>
         /// 重新另外使用新的 SQL 命令重建 SQLCmd 命令
@@ -91,7 +92,8 @@ namespace Veltalix.Data
         {
             Conn.Open();
             SQLCmd = new OleDbCommand(SQL, Conn);
-            Reader = SQLCmd.ExecuteReader(CommandBehavior.CloseConnection);
+            try { Reader = SQLCmd.ExecuteReader(CommandBehavior.CloseConnection); }
+            catch { Conn.Close(); throw; }
         }
         /// <summary>
         /// 使用已建立的 SQLCmd 命令
@@ -99,8 +101,8 @@ namespace Veltalix.Data
         public void ExecuteNonQuery()
         {
             Conn.Open();
-            SQLCmd.ExecuteNonQuery();
-            Conn.Close();
+            try { SQLCmd.ExecuteNonQuery(); }
+            finally { Conn.Close(); }
         }
         /// <summary>
         /// 重新另外使用新的 SQL 命令重建 SQLCmd 命令
@@ -109,8 +111,8 @@ namespace Veltalix.Data
         {
             Conn.Open();
             SQLCmd = new OleDbCommand(SQL, Conn);
-            SQLCmd.ExecuteNonQuery();
-            Conn.Close();
+            try { SQLCmd.ExecuteNonQuery(); }
+            finally { Conn.Close(); }
         }
         /// <summary>
         /// 判断是否相同表格已存在

@@ -61,7 +61,8 @@ namespace Veltalix.Data
         public void ExecuteReader()
         {
             Conn.Open();
-            Reader = SQLCmd.ExecuteReader(CommandBehavior.CloseConnection);
+            try { Reader = SQLCmd.ExecuteReader(CommandBehavior.CloseConnection); }
+            catch { Conn.Close(); throw; }
         }
         /// <summary>
         /// 重新另外使用新的 SQL 命令重建 SQLCmd 命令
@@ -70,7 +71,8 @@ namespace Veltalix.Data
         {
             Conn.Open();
             SQLCmd = new SqlCommand(SQL, Conn);
-            Reader = SQLCmd.ExecuteReader(CommandBehavior.CloseConnection);
+            try { Reader = SQLCmd.ExecuteReader(CommandBehavior.CloseConnection); }
+            catch { Conn.Close(); throw; }
         }
         /// <summary>
         /// 使用已建立的 SQLCmd 命令
@@ -78,8 +80,8 @@ namespace Veltalix.Data
         public void ExecuteNonQuery()
         {
             Conn.Open();
-            SQLCmd.ExecuteNonQuery();
-            Conn.Close();
+            try { SQLCmd.ExecuteNonQuery(); }
+            finally { Conn.Close(); }
         }
         /// <summary>
         /// 重新另外使用新的 SQL 命令重建 SQLCmd 命令
@@ -88,8 +90,8 @@ namespace Veltalix.Data
         {
             Conn.Open();
             SQLCmd = new SqlCommand(SQL, Conn);
-            SQLCmd.ExecuteNonQuery();
-            Conn.Close();
+            try { SQLCmd.ExecuteNonQuery(); }
+            finally { Conn.Close(); }
         }
         #endregion
 

@@ -92,7 +92,9 @@ Public Class Form1
                     MyGDI.Refresh(MyCatch)
 
                     ' 开始重绘
-                    RePaint(Me.CreateGraphics)
+                    Using G As Graphics = Me.CreateGraphics
+                        RePaint(G)
+                    End Using
 
                 End Using
 
@@ -107,7 +109,9 @@ Public Class Form1
             MyGDI.Refresh(MyCatch)
             ' Drawn at once through CreateGraphics rather than waiting for a Paint event; the
             ' buffer now holds the white background plus any layers.
-            RePaint(Me.CreateGraphics)
+            Using G As Graphics = Me.CreateGraphics
+                RePaint(G)
+            End Using
 
         End If
 

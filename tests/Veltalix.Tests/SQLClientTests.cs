@@ -36,4 +36,19 @@ public class SQLClientTests
             Environment.CurrentDirectory = cwd;
         }
     }
+
+    [Fact]
+    public void AFailedCommandClosesTheConnectionSoTheSameObjectRunsTheNext()
+    {
+        using (var ole = new OleDB(TestDatabase.NewDatabase()))
+        using (var sql = new SQLClient("Data Source=127.0.0.1;Initial Catalog=Shop" + Guid.NewGuid().ToString("N") + ";User Id=sa;Password=x;"))
+        {
+            Assert.ThrowsAny<Exception>(() => ole.ExecuteNonQuery("insert into [Missing] values (1)"));
+            Assert.ThrowsAny<Exception>(() => ole.ExecuteReader("select * from [Missing]"));
+            ole.ExecuteNonQuery("create table [Note] ([Text] text)");
+            Assert.ThrowsAny<Exception>(() => sql.ExecuteNonQuery("insert into [Missing] values (1)"));
+            Assert.ThrowsAny<Exception>(() => sql.ExecuteReader("select * from [Missing]"));
+            sql.ExecuteNonQuery("create table [Note] ([Text] text)");
+        }
+    }
 }
