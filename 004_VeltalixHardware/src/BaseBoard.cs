@@ -21,12 +21,12 @@ namespace Veltalix.Hardware
                 V_Win32_BaseBoard.Caption = V_ManagementObject.Properties["Caption"].Value != null ? (String)V_ManagementObject.Properties["Caption"].Value : "";
                 V_Win32_BaseBoard.ConfigOptions = V_ManagementObject.Properties["ConfigOptions"].Value != null ? (String[])V_ManagementObject.Properties["ConfigOptions"].Value : new String[] { };
                 V_Win32_BaseBoard.CreationClassName = V_ManagementObject.Properties["CreationClassName"].Value != null ? (String)V_ManagementObject.Properties["CreationClassName"].Value : "";
-                V_Win32_BaseBoard.Depth = V_ManagementObject.Properties["Depth"].Value != null ? (Double)V_ManagementObject.Properties["Depth"].Value : (double)0;
+                V_Win32_BaseBoard.Depth = V_ManagementObject.Properties["Depth"].Value != null ? (Single)V_ManagementObject.Properties["Depth"].Value : (double)0;
                 V_Win32_BaseBoard.Description = V_ManagementObject.Properties["Description"].Value != null ? (String)V_ManagementObject.Properties["Description"].Value : "";
-                V_Win32_BaseBoard.Height = V_ManagementObject.Properties["Height"].Value != null ? (Double)V_ManagementObject.Properties["Height"].Value : (double)0;
+                V_Win32_BaseBoard.Height = V_ManagementObject.Properties["Height"].Value != null ? (Single)V_ManagementObject.Properties["Height"].Value : (double)0;
                 V_Win32_BaseBoard.HostingBoard = V_ManagementObject.Properties["HostingBoard"].Value != null ? (Boolean)V_ManagementObject.Properties["HostingBoard"].Value : false;
                 V_Win32_BaseBoard.HotSwappable = V_ManagementObject.Properties["HotSwappable"].Value != null ? (Boolean)V_ManagementObject.Properties["HotSwappable"].Value : false;
-                V_Win32_BaseBoard.InstallDate = V_ManagementObject.Properties["InstallDate"].Value != null ? (DateTime)V_ManagementObject.Properties["InstallDate"].Value : DateTime.Parse("1990-01-01");
+                V_Win32_BaseBoard.InstallDate = V_ManagementObject.Properties["InstallDate"].Value != null ? ManagementDateTimeConverter.ToDateTime((string)V_ManagementObject.Properties["InstallDate"].Value) : DateTime.Parse("1990-01-01");
                 V_Win32_BaseBoard.Manufacturer = V_ManagementObject.Properties["Manufacturer"].Value != null ? (String)V_ManagementObject.Properties["Manufacturer"].Value : "";
                 V_Win32_BaseBoard.Model = V_ManagementObject.Properties["Model"].Value != null ? (String)V_ManagementObject.Properties["Model"].Value : "";
                 V_Win32_BaseBoard.Name = V_ManagementObject.Properties["Name"].Value != null ? (String)V_ManagementObject.Properties["Name"].Value : "";
@@ -45,8 +45,8 @@ namespace Veltalix.Hardware
                 V_Win32_BaseBoard.Status = V_ManagementObject.Properties["Status"].Value != null ? (String)V_ManagementObject.Properties["Status"].Value : "";
                 V_Win32_BaseBoard.Tag = V_ManagementObject.Properties["Tag"].Value != null ? (String)V_ManagementObject.Properties["Tag"].Value : "";
                 V_Win32_BaseBoard.Version = V_ManagementObject.Properties["Version"].Value != null ? (String)V_ManagementObject.Properties["Version"].Value : "";
-                V_Win32_BaseBoard.Weight = V_ManagementObject.Properties["Weight"].Value != null ? (Double)V_ManagementObject.Properties["Weight"].Value : (double)0;
-                V_Win32_BaseBoard.Width = V_ManagementObject.Properties["Width"].Value != null ? (Double)V_ManagementObject.Properties["Width"].Value : (double)0;
+                V_Win32_BaseBoard.Weight = V_ManagementObject.Properties["Weight"].Value != null ? (Single)V_ManagementObject.Properties["Weight"].Value : (double)0;
+                V_Win32_BaseBoard.Width = V_ManagementObject.Properties["Width"].Value != null ? (Single)V_ManagementObject.Properties["Width"].Value : (double)0;
                 V_Win32_BaseBoards.Add(V_Win32_BaseBoard);
             }
 

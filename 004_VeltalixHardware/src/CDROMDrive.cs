@@ -37,7 +37,7 @@ namespace Veltalix.Hardware
                 V_Win32_CDROMDrive.FileSystemFlags = V_ManagementObject.Properties["FileSystemFlags"].Value != null ? (UInt16)V_ManagementObject.Properties["FileSystemFlags"].Value : (ushort)0;
                 V_Win32_CDROMDrive.FileSystemFlagsEx = V_ManagementObject.Properties["FileSystemFlagsEx"].Value != null ? (UInt32)V_ManagementObject.Properties["FileSystemFlagsEx"].Value : (uint)0;
                 V_Win32_CDROMDrive.Id = V_ManagementObject.Properties["Id"].Value != null ? (String)V_ManagementObject.Properties["Id"].Value : "";
-                V_Win32_CDROMDrive.InstallDate = V_ManagementObject.Properties["InstallDate"].Value != null ? (DateTime)V_ManagementObject.Properties["InstallDate"].Value : DateTime.Parse("1990-01-01");
+                V_Win32_CDROMDrive.InstallDate = V_ManagementObject.Properties["InstallDate"].Value != null ? ManagementDateTimeConverter.ToDateTime((string)V_ManagementObject.Properties["InstallDate"].Value) : DateTime.Parse("1990-01-01");
                 V_Win32_CDROMDrive.LastErrorCode = V_ManagementObject.Properties["LastErrorCode"].Value != null ? (UInt32)V_ManagementObject.Properties["LastErrorCode"].Value : (uint)0;
                 V_Win32_CDROMDrive.Manufacturer = V_ManagementObject.Properties["Manufacturer"].Value != null ? (String)V_ManagementObject.Properties["Manufacturer"].Value : "";
                 V_Win32_CDROMDrive.MaxBlockSize = V_ManagementObject.Properties["MaxBlockSize"].Value != null ? (UInt64)V_ManagementObject.Properties["MaxBlockSize"].Value : (ulong)0;

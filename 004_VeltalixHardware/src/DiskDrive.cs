@@ -31,7 +31,7 @@ namespace Veltalix.Hardware
                 item.ErrorDescription = mo.Properties["ErrorDescription"].Value != null ? (string)mo.Properties["ErrorDescription"].Value : "";
                 item.ErrorMethodology = mo.Properties["ErrorMethodology"].Value != null ? (string)mo.Properties["ErrorMethodology"].Value : "";
                 item.Index = mo.Properties["Index"].Value != null ? (uint)mo.Properties["Index"].Value : 0u;
-                item.InstallDate = mo.Properties["InstallDate"].Value != null ? (DateTime)mo.Properties["InstallDate"].Value : DateTime.Parse("1990-01-01");
+                item.InstallDate = mo.Properties["InstallDate"].Value != null ? ManagementDateTimeConverter.ToDateTime((string)mo.Properties["InstallDate"].Value) : DateTime.Parse("1990-01-01");
                 item.InterfaceType = mo.Properties["InterfaceType"].Value != null ? (string)mo.Properties["InterfaceType"].Value : "";
                 item.LastErrorCode = mo.Properties["LastErrorCode"].Value != null ? (uint)mo.Properties["LastErrorCode"].Value : 0u;
                 item.Manufacturer = mo.Properties["Manufacturer"].Value != null ? (string)mo.Properties["Manufacturer"].Value : "";

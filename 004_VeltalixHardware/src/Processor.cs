@@ -35,7 +35,7 @@ namespace Veltalix.Hardware
                 iWin32_Processor.ErrorDescription = mgmtObject.Properties["ErrorDescription"].Value != null ? (string)mgmtObject.Properties["ErrorDescription"].Value : "";
                 iWin32_Processor.ExtClock = (uint)(mgmtObject.Properties["ExtClock"].Value != null ? (uint)mgmtObject.Properties["ExtClock"].Value : 0);
                 iWin32_Processor.Family = mgmtObject.Properties["Family"].Value != null ? (ushort)mgmtObject.Properties["Family"].Value : (ushort)0;
-                iWin32_Processor.InstallDate = mgmtObject.Properties["InstallDate"].Value != null ? (DateTime)mgmtObject.Properties["InstallDate"].Value : DateTime.Parse("1990-01-01");
+                iWin32_Processor.InstallDate = mgmtObject.Properties["InstallDate"].Value != null ? ManagementDateTimeConverter.ToDateTime((string)mgmtObject.Properties["InstallDate"].Value) : DateTime.Parse("1990-01-01");
                 iWin32_Processor.L2CacheSize = (uint)(mgmtObject.Properties["L2CacheSize"].Value != null ? (uint)mgmtObject.Properties["L2CacheSize"].Value : 0);
                 iWin32_Processor.L2CacheSpeed = (uint)(mgmtObject.Properties["L2CacheSpeed"].Value != null ? (uint)mgmtObject.Properties["L2CacheSpeed"].Value : 0);
                 iWin32_Processor.L3CacheSize = (uint)(mgmtObject.Properties["L3CacheSize"].Value != null ? (uint)mgmtObject.Properties["L3CacheSize"].Value : 0);

@@ -28,7 +28,7 @@ namespace Veltalix.Hardware
                 iWin32_SoundDevice.DMABufferSize = mgmtObject.Properties["DMABufferSize"].Value != null ? (ushort)mgmtObject.Properties["DMABufferSize"].Value : (ushort)0;
                 iWin32_SoundDevice.ErrorCleared = mgmtObject.Properties["ErrorCleared"].Value != null ? (bool)mgmtObject.Properties["ErrorCleared"].Value : false;
                 iWin32_SoundDevice.ErrorDescription = mgmtObject.Properties["ErrorDescription"].Value != null ? (string)mgmtObject.Properties["ErrorDescription"].Value : "";
-                iWin32_SoundDevice.InstallDate = mgmtObject.Properties["InstallDate"].Value != null ? (DateTime)mgmtObject.Properties["InstallDate"].Value : DateTime.Parse("1990-01-01");
+                iWin32_SoundDevice.InstallDate = mgmtObject.Properties["InstallDate"].Value != null ? ManagementDateTimeConverter.ToDateTime((string)mgmtObject.Properties["InstallDate"].Value) : DateTime.Parse("1990-01-01");
                 iWin32_SoundDevice.LastErrorCode = (uint)(mgmtObject.Properties["LastErrorCode"].Value != null ? (uint)mgmtObject.Properties["LastErrorCode"].Value : 0);
                 iWin32_SoundDevice.Manufacturer = mgmtObject.Properties["Manufacturer"].Value != null ? (string)mgmtObject.Properties["Manufacturer"].Value : "";
                 iWin32_SoundDevice.MPU401Address = (uint)(mgmtObject.Properties["MPU401Address"].Value != null ? (uint)mgmtObject.Properties["MPU401Address"].Value : 0);

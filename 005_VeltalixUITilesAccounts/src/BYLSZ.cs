@@ -175,6 +175,7 @@ namespace Veltalix.UI.Tiles.Accounts
             PrintDocument printDocument1 = new PrintDocument();
             printDocument1.BeginPrint += new PrintEventHandler(pDoc_BeginPrint);
             printDocument1.PrintPage += new PrintPageEventHandler(pDoc_PrintPage);
+            printDialog1.Document = printDocument1;
 
             if (printDialog1.ShowDialog() == DialogResult.OK)
             {

@@ -338,6 +338,7 @@ namespace Veltalix.UI.Tiles.Accounts
 			System.Drawing.Printing.PrintDocument pDoc = new System.Drawing.Printing.PrintDocument();
 			pDoc.BeginPrint += new System.Drawing.Printing.PrintEventHandler(pDoc_BeginPrint);
 			pDoc.PrintPage += new System.Drawing.Printing.PrintPageEventHandler(pDoc_PrintPage);
+			pd.Document = pDoc;
 			if (pd.ShowDialog() == DialogResult.OK)
 			{
 				pDoc.DefaultPageSettings.Landscape = _PrintLandscape;
