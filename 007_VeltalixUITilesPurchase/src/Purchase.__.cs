@@ -252,7 +252,7 @@ namespace Veltalix.UI.Tiles.Purchase
 								r["ProductPrice"].Value = ((Double)((double)execution.Structure.PurchasePrice)).toMoney;
 
 								r["Price"].Value = Double.Source(r["ProductPrice"].ValueAsDouble).toMoney;
-								r["SellPrice"].Value = Double.Source(r["Price"].ValueAsDouble).toMoney;
+								r["SellPrice"].Value = ((Double)((double)execution.Structure.Price)).toMoney;
 								r["Total"].Value = Double.Source(r["Amount"].ValueAsDouble * r["Price"].ValueAsDouble).toMoney;
 								base.OnBaseStatistics();
 							}

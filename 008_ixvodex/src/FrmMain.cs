@@ -366,9 +366,9 @@ namespace ixvodex
         /// <param name="e"></param>
         private void gRight_Paint(Ly.GUI.Object sender, Ly.GUI.EventArgs.PaintEventArgs e)
         {
-            using (Graphics g = e.Graphics)
+            Graphics g = e.Graphics;
+            using (Brush b = new SolidBrush(Color.FromArgb(100, Color.White)))
             {
-                Brush b = new SolidBrush(Color.FromArgb(100, Color.White));
                 g.FillPie(b, new Rectangle(0, 0, 10, 10), 180, 90);
                 g.FillRectangle(b, new Rectangle(0, 5, 5, gRight.Height - 11));
                 g.FillPie(b, new Rectangle( 0, gRight.Height-11, 10, 10), 90, 90);
@@ -716,7 +716,7 @@ namespace ixvodex
 
         private void panTiles_Resize(object sender, EventArgs e)
         {
-            RePaint(panTiles.CreateGraphics ());
+            using (Graphics g = panTiles.CreateGraphics()) RePaint(g);
         }
 
 

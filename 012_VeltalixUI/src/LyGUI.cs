@@ -106,11 +106,7 @@ namespace Ly.GUI
             var bmp = new Bitmap(System.Math.Max(Width, 1), System.Math.Max(Height, 1));
             using (Graphics g = Graphics.FromImage(bmp)) OnPaintBackground(g);
             if (Paint != null)
-            {
-                Graphics g = Graphics.FromImage(bmp);
-                Paint(this, new EventArgs.PaintEventArgs(g));
-                try { g.Dispose(); } catch (System.Exception) { }
-            }
+                using (Graphics g = Graphics.FromImage(bmp)) Paint(this, new EventArgs.PaintEventArgs(g));
             using (Graphics g = Graphics.FromImage(bmp))
                 foreach (Object child in Children.Where(c => c.Visible).ToList())
                     using (Bitmap b = child.Render()) g.DrawImageUnscaled(b, child.Location);

@@ -17,17 +17,20 @@ Public Class HttpProxy
     End Sub
 
     Private Sub WaitForData()
+        ' One outbound connection per client connection: it is made at the first host header, and
+        ' later chunks (a request body, tunnelled data) go to it.
+        Dim MyProxyClient As New HttpProxyClient
+        AddHandler MyProxyClient.Error, AddressOf MyTcp_Error
         Try
             Do While MyWork
                 Dim LIUnit = 1024 * 100
                 Dim LIBytes(LIUnit - 1) As Byte
                 Dim LIRec As Integer = 0
                 LIRec = MySocket.Receive(LIBytes, LIUnit, System.Net.Sockets.SocketFlags.None)
+                If LIRec = 0 Then Exit Do
                 If LIRec > 0 Then
                     ReDim Preserve LIBytes(LIRec - 1)
-                    Dim MyProxyClient As New HttpProxyClient
                     Dim LIPort As Integer = 80
-                    AddHandler MyProxyClient.Error, AddressOf MyTcp_Error
                     Dim LIStr = System.Text.Encoding.UTF8.GetString(LIBytes)
                     If LIStr.StartsWith("CONNECT ") Then LIPort = 443
                     Dim LIArray = LIStr.Split(vbCrLf)
@@ -48,13 +51,20 @@ Public Class HttpProxy
                             Exit For
                         End If
                     Next
-                    MyProxyClient.SendBytes(LIBytes)
+                    If LIStr.StartsWith("CONNECT ") Then
+                        MySocket.Send(System.Text.Encoding.ASCII.GetBytes("HTTP/1.1 200 Connection established" & vbCrLf & vbCrLf))
+                    Else
+                        MyProxyClient.SendBytes(LIBytes)
+                    End If
                 End If
                 System.Threading.Thread.Sleep(1)
             Loop
         Catch ex As Exception
 
         End Try
+        MyWork = False
+        MyProxyClient.Close()
+        MySocket.Close()
     End Sub
 
     Public Overrides Sub GetData(ByVal bytes() As Byte)
@@ -103,6 +113,7 @@ Public Class HttpProxyClient
                 Dim LIBytes(LIUnit - 1) As Byte
                 Dim LIRec As Integer = 0
                 LIRec = MySocket.Receive(LIBytes, LIUnit, System.Net.Sockets.SocketFlags.None)
+                If LIRec = 0 Then Exit Do
                 If LIRec > 0 Then
                     MyServerSocket.Send(LIBytes, LIRec, System.Net.Sockets.SocketFlags.None)
                 End If
@@ -111,5 +122,7 @@ Public Class HttpProxyClient
         Catch ex As Exception
 
         End Try
+        ' The server has closed: so does the client's connection, which ends its HttpProxy.
+        MyServerSocket.Close()
     End Sub
 End Class

@@ -23,7 +23,9 @@ Public Class HttpProxyServer
                 If e.Cancel = False Then
                     Dim MyHttpProxy As HttpProxy = e.Protocol
                     MyHttpProxy.Start()
-                    MyItems.Add(MyHttpProxy)
+                    SyncLock MyItems
+                        MyItems.Add(MyHttpProxy)
+                    End SyncLock
                 End If
             End If
 

@@ -28,39 +28,47 @@ Public Class TcpServer
     End Sub
     Public Property AutoTimeOut As Integer
     ''' <summary>
-    ''' Counts only running handlers; Items also holds handlers that were stopped but never removed.
+    ''' Counts only running handlers; Items can still hold one that stopped since the last check.
     ''' </summary>
     Public ReadOnly Property Count As Integer
         Get
             Dim amt As Integer = 0
-            For Each pro As Base In MyItems
-                If pro.IsWork Then
-                    amt += 1
-                End If
-            Next
+            SyncLock MyItems
+                For Each pro As Base In MyItems
+                    If pro.IsWork Then
+                        amt += 1
+                    End If
+                Next
+            End SyncLock
             Return amt
         End Get
     End Property
     ''' <summary>
-    ''' Every 100 ms, stops handlers that are dead or idle past AutoTimeOut; they stay in MyItems.
+    ''' Every 100 ms, stops handlers that are dead or idle past AutoTimeOut and removes them from
+    ''' MyItems, under the lock that the listen thread takes to add.
     ''' </summary>
     Private Sub CheckTimeOut()
         While IsListenWork
-            For Each pro As Base In MyItems
-                If Not pro.IsWork Or pro.FreeTick > AutoTimeOut Then
-                    '清除死掉或等待超时的
-                    pro.Stop()
-                End If
-            Next
+            SyncLock MyItems
+                For Each pro As Base In MyItems.ToArray()
+                    If Not pro.IsWork Or pro.FreeTick > AutoTimeOut Then
+                        '清除死掉或等待超时的
+                        pro.Stop()
+                        MyItems.Remove(pro)
+                    End If
+                Next
+            End SyncLock
             Thread.Sleep(100)
         End While
     End Sub
     Sub [Stop]()
         Try
-            For Each pro As Base In MyItems
-                pro.Stop()
-            Next
-            MyItems.Clear()
+            SyncLock MyItems
+                For Each pro As Base In MyItems
+                    pro.Stop()
+                Next
+                MyItems.Clear()
+            End SyncLock
             IsListenWork = False
             ListenThread.Abort()
             CheckThread.Abort()
@@ -83,7 +91,9 @@ Public Class TcpServer
                 ' then started and tracked.
                 If Not e.Cancel Then
                     e.Protocol.Start()
-                    MyItems.Add(e.Protocol)
+                    SyncLock MyItems
+                        MyItems.Add(e.Protocol)
+                    End SyncLock
                 End If
             End If
             Thread.Sleep(1)

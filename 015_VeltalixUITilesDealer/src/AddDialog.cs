@@ -156,7 +156,6 @@ namespace Veltalix.UI.Tiles.Dealer
 					exp.Structure.Name = Name;
 
 					exp.Structure.QQ = QQ;
-					exp.Structure.Remarks = "";
 					exp.Structure.Tel = Tel;
 
 					exp.UpdateByID();

@@ -33,6 +33,53 @@ Public Class DataTablesTests
         Next
     End Sub
 
+    ''' <summary>Each table class with an amount column, and that column.</summary>
+    Public Shared ReadOnly Amounts As String(,) = {
+        {"Accounts", "Income"}, {"Client", "Payables"}, {"ClientAccounts", "Paid"}, {"Dealer", "Payables"}, {"DealerAccounts", "Paid"},
+        {"Product", "PurchasePrice"}, {"ProductStock", "Out"}, {"Sell", "Price"}, {"SellList", "TotalFinal"}}
+
+    <Fact>
+    Public Sub FractionalAmountsAreAddedAndUpdatedUnderACommaDecimalCulture()
+        Dim conn As String = NewDatabase()
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            For i As Integer = 0 To Amounts.GetLength(0) - 1
+                Dim name As String = Amounts(i, 0), field As String = Amounts(i, 1)
+                Dim t As Object = Activator.CreateInstance(GetType(Base).Assembly.GetType("Veltalix.Data.Tables." & name & ".Execution"), conn)
+                CallByName(t.Structure, field, CallType.Let, 12.5)
+                t.Add()
+                t.GetDatas()
+                Dim id As Long = t.StructureCollection(0).ID
+                t.GetDataByID(id)
+                CallByName(t.Structure, field, CallType.Let, 7.25)
+                t.UpdateByID()
+                t.GetDataByID(id)
+                Assert.Equal(7.25, CDbl(CallByName(t.Structure, field, CallType.Get)))
+            Next
+            Using p As New Product.ExecutionExp(conn), s As New ProductStock.Execution(conn)
+                s.Structure.ProductID = "1" : s.Structure.In = 0.5 : s.Add()
+                p.StockRecalculatedByID(1)
+                p.GetDataByID(1)
+                Assert.Equal(0.5, p.Structure.Stock)
+            End Using
+            Using c As New Client.ExecutionExp(conn), a As New ClientAccounts.Execution(conn)
+                a.Structure.ClientID = 1 : a.Structure.Payables = 0.5 : a.Add()
+                c.PayablesRecalculatedByID(1)
+                c.GetDataByID(1)
+                Assert.Equal(0.5, c.Structure.Payables)
+            End Using
+            Using d As New Dealer.ExecutionExp(conn), a As New DealerAccounts.Execution(conn)
+                a.Structure.ClientID = 1 : a.Structure.Payables = 0.5 : a.Add()
+                d.PayablesRecalculatedByID(1)
+                d.GetDataByID(1)
+                Assert.Equal(0.5, d.Structure.Payables)
+            End Using
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
+
     <Fact>
     Public Sub ClientAndDealerAreFoundByKeyAndByName()
         Dim conn As String = NewDatabase()
@@ -59,7 +106,7 @@ Public Class DataTablesTests
         Using p As New Product.ExecutionExp(conn)
             p.Structure.Name = "Green tea" : p.Structure.Initials = "GT" : p.Structure.Belong = 1 : p.Add()
             p.Structure.Name = "Orphan" : p.Structure.Belong = 99 : p.Add()
-            p.GetDatasByKey("gt")
+            Assert.True(p.GetDatasByKey("gt"))
             Assert.Equal("其他", Assert.Single(p.StructureCollection)("BelongName"))
             p.GetDatasByKey("其他")
             Assert.Equal("Green tea", Assert.Single(p.StructureCollection).Name)

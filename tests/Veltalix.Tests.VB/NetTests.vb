@@ -132,6 +132,7 @@ Public Class NetTests
             Using raw As New System.Net.Sockets.TcpClient("127.0.0.1", port)
                 Assert.True(WaitFor(Function() srv.Items.Count = 1))
                 Assert.True(WaitFor(Function() srv.Count = 0))
+                Assert.True(WaitFor(Function() srv.Items.Count = 0))
                 raw.Client.ReceiveTimeout = 5000
                 Assert.Equal(0, raw.Client.Receive(New Byte(9) {}))
             End Using
@@ -157,6 +158,39 @@ Public Class NetTests
             Assert.Equal(0, atServer(5))
         Finally
             client.Close()
+            srv.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SocketsServerJoinsAFrameSentInPartsEndsWhenThePeerClosesAndLeavesACancelledOneIdle()
+        Dim port As Integer = FreePort()
+        Dim srv As New Veltalix.Net.Sockets.TcpServer("127.0.0.1", port)
+        Dim frames As New List(Of Byte())
+        Dim peer As Veltalix.Net.Sockets.Socket = Nothing, cancelled As Veltalix.Net.Sockets.Socket = Nothing
+        AddHandler srv.ConnectionRequest, Sub(s, e)
+                                              If peer IsNot Nothing Then e.Cancel = True : cancelled = e.Socket : Return
+                                              peer = e.Socket
+                                              AddHandler e.Socket.GetBytes, Sub(s2, e2) frames.Add(e2.Bytes)
+                                          End Sub
+        srv.Start()
+        Try
+            Using raw As New System.Net.Sockets.TcpClient("127.0.0.1", port)
+                Dim frame(Veltalix.Net.Sockets.Socket.DATA_LENGTH_SEND - 1) As Byte
+                frame(0) = 7 : frame(frame.Length - 1) = 9
+                raw.Client.Send(frame, 600, SocketFlags.None)
+                Thread.Sleep(300)
+                raw.Client.Send(frame, 600, frame.Length - 600, SocketFlags.None)
+                Assert.True(WaitFor(Function() frames.Count > 0))
+                Thread.Sleep(300)
+                Assert.Equal(frame, Assert.Single(frames))
+            End Using
+            Assert.True(WaitFor(Function() Not peer.Worked))
+            Using other As New System.Net.Sockets.TcpClient("127.0.0.1", port)
+                Assert.True(WaitFor(Function() cancelled IsNot Nothing))
+                Assert.False(cancelled.Worked)
+            End Using
+        Finally
             srv.Stop()
         End Try
     End Sub
@@ -218,7 +252,53 @@ Public Class NetTests
                                         Return text.EndsWith("got /stock")
                                     End Function))
                 Assert.StartsWith("HTTP/1.0 200 OK", text)
+                Assert.Equal(0, s.Read(buf, 0, buf.Length))
             End Using
+        Finally
+            proxy.Stop()
+            web.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub HttpProxySendsABodyInALaterChunkToTheSameServerAndOpensTunnels()
+        Dim web As New TcpListener(IPAddress.Loopback, 0)
+        web.Start()
+        Dim webPort As Integer = CType(web.LocalEndpoint, IPEndPoint).Port
+        Dim webThread As New Thread(Sub()
+                                        For i As Integer = 1 To 2
+                                            Using c = web.AcceptTcpClient(), s = c.GetStream()
+                                                Dim buf(4095) As Byte, got As String = "", n As Integer
+                                                Do
+                                                    n = s.Read(buf, 0, buf.Length)
+                                                    got &= Encoding.ASCII.GetString(buf, 0, n)
+                                                Loop Until n = 0 OrElse got.EndsWith("tea")
+                                                Dim reply = Encoding.ASCII.GetBytes("got " & got.Length)
+                                                s.Write(reply, 0, reply.Length)
+                                            End Using
+                                        Next
+                                    End Sub)
+        webThread.IsBackground = True
+        webThread.Start()
+        Dim port As Integer = FreePort()
+        Dim proxy As New HttpProxyServer("127.0.0.1", port)
+        AddHandler proxy.ConnectionRequest, Sub(s, e) e.Protocol = New HttpProxy(e.Socket)
+        proxy.Start()
+        Try
+            Dim post As String = "POST /stock HTTP/1.0" & vbCrLf & "Host: 127.0.0.1:" & webPort & vbCrLf & "Content-Length: 3" & vbCrLf & vbCrLf
+            Dim connect As String = "CONNECT 127.0.0.1:" & webPort & " HTTP/1.1" & vbCrLf & "Host: 127.0.0.1:" & webPort & vbCrLf & vbCrLf
+            For Each head As String In {post, connect}
+                Using c As New System.Net.Sockets.TcpClient("127.0.0.1", port), s = c.GetStream()
+                    c.ReceiveTimeout = 5000
+                    Dim buf(4095) As Byte
+                    s.Write(Encoding.ASCII.GetBytes(head), 0, head.Length)
+                    If head Is connect Then Assert.Equal("HTTP/1.1 200 Connection established" & vbCrLf & vbCrLf, Encoding.ASCII.GetString(buf, 0, s.Read(buf, 0, buf.Length)))
+                    Thread.Sleep(300)
+                    s.Write(Encoding.ASCII.GetBytes("tea"), 0, 3)
+                    Dim expected As String = "got " & If(head Is connect, 3, post.Length + 3)
+                    Assert.Equal(expected, Encoding.ASCII.GetString(buf, 0, s.Read(buf, 0, buf.Length)))
+                End Using
+            Next
         Finally
             proxy.Stop()
             web.Stop()

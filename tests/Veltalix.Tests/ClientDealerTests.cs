@@ -36,6 +36,7 @@ public class ClientDealerTests
         Assert.Single(UITests.DismissingMessageBoxes(() => UITests.Call(again, "button3_Click", null, EventArgs.Empty)));
         Assert.NotEqual(DialogResult.OK, again.DialogResult);
         long id = Assert.Single(Dealers(conn).StructureCollection).ID;
+        using (var x = new Veltalix.Data.Tables.Dealer.ExecutionExp(conn)) { x.GetDataByID(id); x.Structure.Remarks = "pays monthly"; x.UpdateByID(); }
 
         var edit = new AddDialog { ConnStr = conn };
         edit.RunAsEdit(id);
@@ -45,6 +46,7 @@ public class ClientDealerTests
         var d = Assert.Single(Dealers(conn).StructureCollection);
         Assert.Equal(id, d.ID);
         Assert.Equal("13900002222", d.Tel);
+        Assert.Equal("pays monthly", d.Remarks);
     }
 
     [Fact]

@@ -239,6 +239,12 @@ public class TicketTests
             a.GetDatas();
             Assert.Equal(100, Assert.Single(a.StructureCollection).Outlay);
         }
+        // A line whose sale price is left as it comes keeps the product's own.
+        var next = NewTicket<JH>(conn);
+        Type(next, "ProductName", 0, "Green Tea");
+        Type(next, "Amount", 0, "1");
+        Click(next, "toolSave");
+        Assert.Equal(26, ProductNamed(conn, "Green Tea").Price);
     }
 
     [Fact]

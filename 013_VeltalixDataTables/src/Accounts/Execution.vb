@@ -53,8 +53,8 @@ Public Class Execution : Inherits Veltalix.Data.Tables.Base
         Using MyOleDB As New Veltalix.Data.OleDB(MyConnStr)
             Dim s_Category As String = New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Category).Value
             Dim s_Date As String = New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Date).Value
-            Dim f_Income As Double = MyStructure.Income
-            Dim f_Outlay As Double = MyStructure.Outlay
+            Dim f_Income As String = MyStructure.Income.ToString(Globalization.CultureInfo.InvariantCulture)
+            Dim f_Outlay As String = MyStructure.Outlay.ToString(Globalization.CultureInfo.InvariantCulture)
             Dim s_Receipt As String = New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Receipt).Value
             Dim s_Remarks As String = New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Remarks).Value
             Dim s_Summary As String = New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Summary).Value
@@ -136,8 +136,8 @@ Public Class Execution : Inherits Veltalix.Data.Tables.Base
             Dim s_Category As String = New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Category).Value
             Dim s_Date As String = New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Date).Value
             Dim l_ID As Long = MyStructure.ID
-            Dim f_Income As Double = MyStructure.Income
-            Dim f_Outlay As Double = MyStructure.Outlay
+            Dim f_Income As String = MyStructure.Income.ToString(Globalization.CultureInfo.InvariantCulture)
+            Dim f_Outlay As String = MyStructure.Outlay.ToString(Globalization.CultureInfo.InvariantCulture)
             Dim s_Receipt As String = New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Receipt).Value
             Dim s_Remarks As String = New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Remarks).Value
             Dim s_Summary As String = New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Summary).Value

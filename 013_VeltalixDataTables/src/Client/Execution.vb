@@ -31,7 +31,7 @@ Public Class Execution
                 Dim NewEMail As String = New ClassAccessValue(.EMail).Value
                 Dim NewFix As String = New ClassAccessValue(.Fix).Value
                 Dim NewName As String = New ClassAccessValue(.Name).Value
-                Dim NewPayables As Double = .Payables
+                Dim NewPayables As String = .Payables.ToString(Globalization.CultureInfo.InvariantCulture)
                 Dim NewQQ As String = New ClassAccessValue(.QQ).Value
                 Dim NewRemarks As String = New ClassAccessValue(.Remarks).Value
                 Dim NewTel As String = New ClassAccessValue(.Tel).Value
@@ -118,7 +118,7 @@ Public Class Execution
                 Dim NewFix As String = New ClassAccessValue(.Fix).Value
                 Dim NewID As Long = .ID
                 Dim NewName As String = New ClassAccessValue(.Name).Value
-                Dim NewPayables As Double = .Payables
+                Dim NewPayables As String = .Payables.ToString(Globalization.CultureInfo.InvariantCulture)
                 Dim NewQQ As String = New ClassAccessValue(.QQ).Value
                 Dim NewRemarks As String = New ClassAccessValue(.Remarks).Value
                 Dim NewTel As String = New ClassAccessValue(.Tel).Value
@@ -210,7 +210,7 @@ Public Class ExecutionExp
         End Using
         Using MyOleDB As New OleDB
             MyOleDB.setConn(gstrConn)
-            MyOleDB.NewCmd("Update  [Client] set Payables=" & NewValue & " where ID=" & TheID)
+            MyOleDB.NewCmd("Update  [Client] set Payables=" & NewValue.ToString(Globalization.CultureInfo.InvariantCulture) & " where ID=" & TheID)
             MyOleDB.ExecuteNonQuery()
         End Using
     End Sub

@@ -27,8 +27,8 @@ Public Class Execution
             With MyStructure
                 Dim NewClientID As Long = .ClientID
                 Dim NewDate As String = New ClassAccessValue(.Date).Value
-                Dim NewPaid As Double = .Paid
-                Dim NewPayables As Double = .Payables
+                Dim NewPaid As String = .Paid.ToString(Globalization.CultureInfo.InvariantCulture)
+                Dim NewPayables As String = .Payables.ToString(Globalization.CultureInfo.InvariantCulture)
                 Dim NewReceipt As String = New ClassAccessValue(.Receipt).Value
                 Dim NewRemarks As String = New ClassAccessValue(.Remarks).Value
                 Dim NewSummary As String = New ClassAccessValue(.Summary).Value
@@ -111,8 +111,8 @@ Public Class Execution
                 Dim NewClientID As Long = .ClientID
                 Dim NewDate As String = New ClassAccessValue(.Date).Value
                 Dim NewID As Long = .ID
-                Dim NewPaid As Double = .Paid
-                Dim NewPayables As Double = .Payables
+                Dim NewPaid As String = .Paid.ToString(Globalization.CultureInfo.InvariantCulture)
+                Dim NewPayables As String = .Payables.ToString(Globalization.CultureInfo.InvariantCulture)
                 Dim NewReceipt As String = New ClassAccessValue(.Receipt).Value
                 Dim NewRemarks As String = New ClassAccessValue(.Remarks).Value
                 Dim NewSummary As String = New ClassAccessValue(.Summary).Value

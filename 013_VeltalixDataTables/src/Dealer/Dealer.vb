@@ -224,7 +224,7 @@ Public Class Execution
             Dim sEMail As String = New ClassAccessValue(MyStructure.EMail).Value
             Dim sFix As String = New ClassAccessValue(MyStructure.Fix).Value
             Dim sName As String = New ClassAccessValue(MyStructure.Name).Value
-            Dim fPayables As Double = MyStructure.Payables
+            Dim fPayables As String = MyStructure.Payables.ToString(Globalization.CultureInfo.InvariantCulture)
             Dim sQQ As String = New ClassAccessValue(MyStructure.QQ).Value
             Dim sRemarks As String = New ClassAccessValue(MyStructure.Remarks).Value
             Dim sTel As String = New ClassAccessValue(MyStructure.Tel).Value
@@ -322,7 +322,7 @@ Public Class Execution
             Dim sFix As String = New ClassAccessValue(MyStructure.Fix).Value
             Dim iID As Long = MyStructure.ID
             Dim sName As String = New ClassAccessValue(MyStructure.Name).Value
-            Dim fPayables As Double = MyStructure.Payables
+            Dim fPayables As String = MyStructure.Payables.ToString(Globalization.CultureInfo.InvariantCulture)
             Dim sQQ As String = New ClassAccessValue(MyStructure.QQ).Value
             Dim sRemarks As String = New ClassAccessValue(MyStructure.Remarks).Value
             Dim sTel As String = New ClassAccessValue(MyStructure.Tel).Value
@@ -416,7 +416,7 @@ Public Class ExecutionExp
             MyOleDB.setConn(gstrConn)
             ' This updates only the table, not the in-memory Structure. Call GetDataByID again to
             ' see the new balance.
-            MyOleDB.NewCmd("Update  [Dealer] set Payables=" & AllIn - AllOut & " where ID=" & TheID)
+            MyOleDB.NewCmd("Update  [Dealer] set Payables=" & (AllIn - AllOut).ToString(Globalization.CultureInfo.InvariantCulture) & " where ID=" & TheID)
             MyOleDB.ExecuteNonQuery()
         End Using
     End Sub

@@ -205,8 +205,8 @@ Public Class Execution
         Using MyOleDB As New OleDB(MyConnStr)
             Dim fClientID As Double = MyStructure.ClientID
             Dim sDate As String = New ClassAccessValue(MyStructure.Date).Value
-            Dim fPaid As Double = MyStructure.Paid
-            Dim fPayables As Double = MyStructure.Payables
+            Dim fPaid As String = MyStructure.Paid.ToString(Globalization.CultureInfo.InvariantCulture)
+            Dim fPayables As String = MyStructure.Payables.ToString(Globalization.CultureInfo.InvariantCulture)
             Dim sReceipt As String = New ClassAccessValue(MyStructure.Receipt).Value
             Dim sRemarks As String = New ClassAccessValue(MyStructure.Remarks).Value
             Dim sSummary As String = New ClassAccessValue(MyStructure.Summary).Value
@@ -296,8 +296,8 @@ Public Class Execution
             Dim fClientID As Double = MyStructure.ClientID
             Dim sDate As String = New ClassAccessValue(MyStructure.Date).Value
             Dim iID As Long = MyStructure.ID
-            Dim fPaid As Double = MyStructure.Paid
-            Dim fPayables As Double = MyStructure.Payables
+            Dim fPaid As String = MyStructure.Paid.ToString(Globalization.CultureInfo.InvariantCulture)
+            Dim fPayables As String = MyStructure.Payables.ToString(Globalization.CultureInfo.InvariantCulture)
             Dim sReceipt As String = New ClassAccessValue(MyStructure.Receipt).Value
             Dim sRemarks As String = New ClassAccessValue(MyStructure.Remarks).Value
             Dim sSummary As String = New ClassAccessValue(MyStructure.Summary).Value

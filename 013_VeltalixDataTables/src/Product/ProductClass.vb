@@ -33,10 +33,10 @@ Namespace Product
                 Dim mCode As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Code)).Value
                 Dim mInitials As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Initials)).Value
                 Dim mName As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Name)).Value
-                Dim mPrice As Double = MyStructure.Price
-                Dim mPurchasePrice As Double = MyStructure.PurchasePrice
-                Dim mSafeStock As Double = MyStructure.SafeStock
-                Dim mStock As Double = MyStructure.Stock
+                Dim mPrice As String = MyStructure.Price.ToString(Globalization.CultureInfo.InvariantCulture)
+                Dim mPurchasePrice As String = MyStructure.PurchasePrice.ToString(Globalization.CultureInfo.InvariantCulture)
+                Dim mSafeStock As String = MyStructure.SafeStock.ToString(Globalization.CultureInfo.InvariantCulture)
+                Dim mStock As String = MyStructure.Stock.ToString(Globalization.CultureInfo.InvariantCulture)
                 Dim mUnit As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Unit)).Value
 
                 Conn.NewCmd("INSERT INTO [Product] ([Belong],[BelongPath],[Code],[Initials],[Name],[Price],[PurchasePrice],[SafeStock],[Stock],[Unit]) VALUES (" & mBelong & "," & mBelongPath & "," & mCode & "," & mInitials & "," & mName & "," & mPrice & "," & mPurchasePrice & "," & mSafeStock & "," & mStock & "," & mUnit & ")")
@@ -118,10 +118,10 @@ Namespace Product
                 Dim mID As Long = MyStructure.ID
                 Dim mInitials As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Initials)).Value
                 Dim mName As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Name)).Value
-                Dim mPrice As Double = MyStructure.Price
-                Dim mPurchasePrice As Double = MyStructure.PurchasePrice
-                Dim mSafeStock As Double = MyStructure.SafeStock
-                Dim mStock As Double = MyStructure.Stock
+                Dim mPrice As String = MyStructure.Price.ToString(Globalization.CultureInfo.InvariantCulture)
+                Dim mPurchasePrice As String = MyStructure.PurchasePrice.ToString(Globalization.CultureInfo.InvariantCulture)
+                Dim mSafeStock As String = MyStructure.SafeStock.ToString(Globalization.CultureInfo.InvariantCulture)
+                Dim mStock As String = MyStructure.Stock.ToString(Globalization.CultureInfo.InvariantCulture)
                 Dim mUnit As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Unit)).Value
 
                 Conn.NewCmd("UPDATE [Product] SET [Belong]=" & mBelong & ",[BelongPath]=" & mBelongPath & ",[Code]=" & mCode & ",[Initials]=" & mInitials & ",[Name]=" & mName & ",[Price]=" & mPrice & ",[PurchasePrice]=" & mPurchasePrice & ",[SafeStock]=" & mSafeStock & ",[Stock]=" & mStock & ",[Unit]=" & mUnit & " where [ID]=" & mID)
@@ -177,6 +177,7 @@ Namespace Product
                     Dim tmpData As Veltalix.Data.Tables.Product.Structure = Execution.FillData(Conn.DataReader)
                     tmpData("BelongName") = Conn.DataReader("BelongName").ToString()
                     Me.StructureCollection.Add(tmpData)
+                    bolReturn = True
                 End While
             End Using
             Return bolReturn
@@ -197,7 +198,7 @@ Namespace Product
             Using Conn As New OleDB()
                 Conn.setConn(gstrConn)
 
-                Conn.NewCmd("Update [Product] set Stock=" & dblStock & " where ID=" & TheID)
+                Conn.NewCmd("Update [Product] set Stock=" & dblStock.ToString(Globalization.CultureInfo.InvariantCulture) & " where ID=" & TheID)
                 Conn.ExecuteNonQuery()
             End Using
         End Sub

@@ -29,8 +29,8 @@ Namespace ProductStock
         Public Sub Add()
             Using Conn As New OleDB(MyConnStr)
                 Dim mDate As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Date)).Value
-                Dim mIn As Double = MyStructure.In
-                Dim mOut As Double = MyStructure.Out
+                Dim mIn As String = MyStructure.In.ToString(Globalization.CultureInfo.InvariantCulture)
+                Dim mOut As String = MyStructure.Out.ToString(Globalization.CultureInfo.InvariantCulture)
                 Dim mProductID As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.ProductID)).Value
                 Dim mRemarks As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Remarks)).Value
                 Dim mSellCode As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.SellCode)).Value
@@ -111,8 +111,8 @@ Namespace ProductStock
             Using Conn As New OleDB(MyConnStr)
                 Dim mDate As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Date)).Value
                 Dim mID As Long = MyStructure.ID
-                Dim mIn As Double = MyStructure.In
-                Dim mOut As Double = MyStructure.Out
+                Dim mIn As String = MyStructure.In.ToString(Globalization.CultureInfo.InvariantCulture)
+                Dim mOut As String = MyStructure.Out.ToString(Globalization.CultureInfo.InvariantCulture)
                 Dim mProductID As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.ProductID)).Value
                 Dim mRemarks As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.Remarks)).Value
                 Dim mSellCode As String = (New Veltalix.Data.Tables.ClassAccessValue(MyStructure.SellCode)).Value

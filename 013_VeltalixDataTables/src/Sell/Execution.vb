@@ -30,16 +30,16 @@ Public Class Execution
     ''' </summary>
     Public Sub Add()
         Using MyOleDB As New Data.OleDB(MyConnStr)
-            Dim TheAmount As Double = MyStructure.Amount
-            Dim TheCess As Double = MyStructure.Cess
-            Dim TheDiscount As Double = MyStructure.Discount
-            Dim ThePrice As Double = MyStructure.Price
+            Dim TheAmount As String = MyStructure.Amount.ToString(Globalization.CultureInfo.InvariantCulture)
+            Dim TheCess As String = MyStructure.Cess.ToString(Globalization.CultureInfo.InvariantCulture)
+            Dim TheDiscount As String = MyStructure.Discount.ToString(Globalization.CultureInfo.InvariantCulture)
+            Dim ThePrice As String = MyStructure.Price.ToString(Globalization.CultureInfo.InvariantCulture)
             Dim TheProductID As Double = MyStructure.ProductID
             Dim TheProductName As String = New ClassAccessValue(MyStructure.ProductName).Value
-            Dim TheProductPrice As Double = MyStructure.ProductPrice
+            Dim TheProductPrice As String = MyStructure.ProductPrice.ToString(Globalization.CultureInfo.InvariantCulture)
             Dim TheRemarks As String = New ClassAccessValue(MyStructure.Remarks).Value
             Dim TheSellCode As String = New ClassAccessValue(MyStructure.SellCode).Value
-            Dim TheTotal As Double = MyStructure.Total
+            Dim TheTotal As String = MyStructure.Total.ToString(Globalization.CultureInfo.InvariantCulture)
             MyOleDB.NewCmd("INSERT INTO [Sell] ([Amount],[Cess],[Discount],[Price],[ProductID],[ProductName],[ProductPrice],[Remarks],[SellCode],[Total]) VALUES (" & TheAmount & "," & TheCess & "," & TheDiscount & "," & ThePrice & "," & TheProductID & "," & TheProductName & "," & TheProductPrice & "," & TheRemarks & "," & TheSellCode & "," & TheTotal & ")")
             MyOleDB.ExecuteNonQuery()
         End Using
@@ -118,17 +118,17 @@ Public Class Execution
     ''' </summary>
     Public Sub UpdateByID()
         Using MyOleDB As New Data.OleDB(MyConnStr)
-            Dim TheAmount As Double = MyStructure.Amount
-            Dim TheCess As Double = MyStructure.Cess
-            Dim TheDiscount As Double = MyStructure.Discount
+            Dim TheAmount As String = MyStructure.Amount.ToString(Globalization.CultureInfo.InvariantCulture)
+            Dim TheCess As String = MyStructure.Cess.ToString(Globalization.CultureInfo.InvariantCulture)
+            Dim TheDiscount As String = MyStructure.Discount.ToString(Globalization.CultureInfo.InvariantCulture)
             Dim TheID As Long = MyStructure.ID
-            Dim ThePrice As Double = MyStructure.Price
+            Dim ThePrice As String = MyStructure.Price.ToString(Globalization.CultureInfo.InvariantCulture)
             Dim TheProductID As Double = MyStructure.ProductID
             Dim TheProductName As String = New ClassAccessValue(MyStructure.ProductName).Value
-            Dim TheProductPrice As Double = MyStructure.ProductPrice
+            Dim TheProductPrice As String = MyStructure.ProductPrice.ToString(Globalization.CultureInfo.InvariantCulture)
             Dim TheRemarks As String = New ClassAccessValue(MyStructure.Remarks).Value
             Dim TheSellCode As String = New ClassAccessValue(MyStructure.SellCode).Value
-            Dim TheTotal As Double = MyStructure.Total
+            Dim TheTotal As String = MyStructure.Total.ToString(Globalization.CultureInfo.InvariantCulture)
             MyOleDB.NewCmd("UPDATE [Sell] SET [Amount]=" & TheAmount & ",[Cess]=" & TheCess & ",[Discount]=" & TheDiscount & ",[Price]=" & ThePrice & ",[ProductID]=" & TheProductID & ",[ProductName]=" & TheProductName & ",[ProductPrice]=" & TheProductPrice & ",[Remarks]=" & TheRemarks & ",[SellCode]=" & TheSellCode & ",[Total]=" & TheTotal & " where [ID]=" & TheID)
             MyOleDB.ExecuteNonQuery()
         End Using

@@ -30,15 +30,15 @@ Public Class Execution
     ''' </summary>
     Public Sub Add()
         Using MyOleDB As New Data.OleDB(MyConnStr)
-            Dim TheAccountsBefore As Double = MyStructure.AccountsBefore
-            Dim TheCash As Double = MyStructure.Cash
+            Dim TheAccountsBefore As String = MyStructure.AccountsBefore.ToString(Globalization.CultureInfo.InvariantCulture)
+            Dim TheCash As String = MyStructure.Cash.ToString(Globalization.CultureInfo.InvariantCulture)
             Dim TheClientID As Double = MyStructure.ClientID
             Dim TheCode As String = New ClassAccessValue(MyStructure.Code).Value
             Dim TheDate As String = New ClassAccessValue(MyStructure.Date).Value
             Dim TheStatus As String = New ClassAccessValue(MyStructure.Status).Value
             Dim TheTime As String = New ClassAccessValue(MyStructure.Time).Value
-            Dim TheTotal As Double = MyStructure.Total
-            Dim TheTotalFinal As Double = MyStructure.TotalFinal
+            Dim TheTotal As String = MyStructure.Total.ToString(Globalization.CultureInfo.InvariantCulture)
+            Dim TheTotalFinal As String = MyStructure.TotalFinal.ToString(Globalization.CultureInfo.InvariantCulture)
             Dim TheUserName As String = New ClassAccessValue(MyStructure.UserName).Value
             MyOleDB.NewCmd("INSERT INTO [SellList] ([AccountsBefore],[Cash],[ClientID],[Code],[Date],[Status],[Time],[Total],[TotalFinal],[UserName]) VALUES (" & TheAccountsBefore & "," & TheCash & "," & TheClientID & "," & TheCode & "," & TheDate & "," & TheStatus & "," & TheTime & "," & TheTotal & "," & TheTotalFinal & "," & TheUserName & ")")
             MyOleDB.ExecuteNonQuery()
@@ -118,16 +118,16 @@ Public Class Execution
     ''' </summary>
     Public Sub UpdateByID()
         Using MyOleDB As New Data.OleDB(MyConnStr)
-            Dim TheAccountsBefore As Double = MyStructure.AccountsBefore
-            Dim TheCash As Double = MyStructure.Cash
+            Dim TheAccountsBefore As String = MyStructure.AccountsBefore.ToString(Globalization.CultureInfo.InvariantCulture)
+            Dim TheCash As String = MyStructure.Cash.ToString(Globalization.CultureInfo.InvariantCulture)
             Dim TheClientID As Double = MyStructure.ClientID
             Dim TheCode As String = New ClassAccessValue(MyStructure.Code).Value
             Dim TheDate As String = New ClassAccessValue(MyStructure.Date).Value
             Dim TheID As Long = MyStructure.ID
             Dim TheStatus As String = New ClassAccessValue(MyStructure.Status).Value
             Dim TheTime As String = New ClassAccessValue(MyStructure.Time).Value
-            Dim TheTotal As Double = MyStructure.Total
-            Dim TheTotalFinal As Double = MyStructure.TotalFinal
+            Dim TheTotal As String = MyStructure.Total.ToString(Globalization.CultureInfo.InvariantCulture)
+            Dim TheTotalFinal As String = MyStructure.TotalFinal.ToString(Globalization.CultureInfo.InvariantCulture)
             Dim TheUserName As String = New ClassAccessValue(MyStructure.UserName).Value
             MyOleDB.NewCmd("UPDATE [SellList] SET [AccountsBefore]=" & TheAccountsBefore & ",[Cash]=" & TheCash & ",[ClientID]=" & TheClientID & ",[Code]=" & TheCode & ",[Date]=" & TheDate & ",[Status]=" & TheStatus & ",[Time]=" & TheTime & ",[Total]=" & TheTotal & ",[TotalFinal]=" & TheTotalFinal & ",[UserName]=" & TheUserName & " where [ID]=" & TheID)
             MyOleDB.ExecuteNonQuery()

@@ -76,9 +76,14 @@ Namespace Sockets
                     ' A new buffer each pass, so a GetBytes handler may keep the array it was
                     ' given.
                     Dim MyBytes(DATA_LENGTH_SEND - 1) As Byte
-                    ' The received count is not passed on; handlers see all 1024 bytes, with zeros
-                    ' after the received data.
-                    Dim Result As Int32 = gBase.Receive(MyBytes, DATA_LENGTH_SEND, SocketFlags.None)
+                    ' Reads until the whole 1024-byte frame is in, so handlers always get one sent
+                    ' frame; a peer that closes (Receive gives 0) ends the loop as an error.
+                    Dim Result As Int32 = 0
+                    Do
+                        Dim Got As Int32 = gBase.Receive(MyBytes, Result, DATA_LENGTH_SEND - Result, SocketFlags.None)
+                        If Got = 0 Then Throw New SocketException(CInt(SocketError.ConnectionReset))
+                        Result += Got
+                    Loop While Result < DATA_LENGTH_SEND
 
                     If Result > 0 Then
                         gTick = Environment.TickCount
@@ -125,7 +130,9 @@ Namespace Sockets
         End Sub
         Public Sub [Stop]()
             gWork = False
-            gThread.Abort()
+            ' The receive thread stops itself after an error: it must not abort itself before the
+            ' socket is closed.
+            If gThread IsNot Thread.CurrentThread Then gThread.Abort()
             gBase.Close()
         End Sub
         ''' <summary>

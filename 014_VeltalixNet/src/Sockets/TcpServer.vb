@@ -89,10 +89,9 @@ Namespace Sockets
                     e.Cancel = False
                     OnConnectionRequest(Me, AcceptSocket(), e)
                     RaiseEvent ConnectionRequest(Me, e)
-                    ' Started before Cancel is checked, so a cancelled connection still receives
-                    ' but is not kept in Items.
-                    e.Socket.Start()
+                    ' Only a connection that is not cancelled is started and kept in Items.
                     If e.Cancel = False Then
+                        e.Socket.Start()
                         MyItems.Add(e.Socket)
                     End If
 
