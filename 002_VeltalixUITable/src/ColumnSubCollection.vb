@@ -50,11 +50,11 @@ Public Class ColumnSubCollection
         Add(itm)
     End Sub
     ''' <summary>
-    ''' Returns the last index whose name matches, or -1 when none does. On an empty collection
-    ''' UBound throws instead.
+    ''' Returns the last index whose name matches, or -1 when none does.
     ''' </summary>
     Public Function GetIndex(ByVal Name As String) As Integer
         Dim Result As Integer = -1
+        If MyItems Is Nothing Then Return Result
         For i = 0 To UBound(MyItems)
             If MyItems(i).Name = Name Then
                 Result = i

@@ -34,13 +34,13 @@ Partial Public Class DataTableDate
     End Sub
 
     Private Sub DataTableDate_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
-        Using bm As New Bitmap(e.ClipRectangle.Width, e.ClipRectangle.Height)
+        Using bm As New Bitmap(Width, Height)
             Using g As Graphics = Graphics.FromImage(bm)
                 g.Clear(Me.BackColor)
                 ' Two 1 px rectangles form a 2 px frame in that margin. Drawing goes to a bitmap
                 ' first and is then copied in one step.
-                g.DrawRectangle(Pens.Orange, 0, 0, e.ClipRectangle.Width - 1, e.ClipRectangle.Height - 1)
-                g.DrawRectangle(Pens.Orange, 1, 1, e.ClipRectangle.Width - 3, e.ClipRectangle.Height - 3)
+                g.DrawRectangle(Pens.Orange, 0, 0, Width - 1, Height - 1)
+                g.DrawRectangle(Pens.Orange, 1, 1, Width - 3, Height - 3)
                  
             End Using
 

@@ -21,12 +21,12 @@ Public Class DataTableList
         Height = ListBox1.Height + 4
     End Sub
     Private Sub DataTableList_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
-        ' The frame is sized from the clip rectangle, not the whole control.
-        Using newbmp As New Bitmap(e.ClipRectangle.Width, e.ClipRectangle.Height)
+        ' The frame is drawn round the whole control, whatever part of it is repainted.
+        Using newbmp As New Bitmap(Width, Height)
             Using g As Graphics = Graphics.FromImage(newbmp)
                 g.Clear(BackColor)
-                g.DrawRectangle(Pens.Orange, 0, 0, e.ClipRectangle.Width - 1, e.ClipRectangle.Height - 1)
-                g.DrawRectangle(Pens.Orange, 1, 1, e.ClipRectangle.Width - 3, e.ClipRectangle.Height - 3)
+                g.DrawRectangle(Pens.Orange, 0, 0, Width - 1, Height - 1)
+                g.DrawRectangle(Pens.Orange, 1, 1, Width - 3, Height - 3)
             End Using
             e.Graphics.DrawImageUnscaled(newbmp, 0, 0)
         End Using

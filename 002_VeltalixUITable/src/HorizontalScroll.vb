@@ -50,9 +50,10 @@ Public Class HorizontalScroll
         MyBase.SetScroll(value)
         ' Equal Min and Max would divide by zero.
         If Max <> Min Then
-            ' E.g. Min 0, Max 100, value 50 and DHTMaxLeft 200 give DHTLeft 100. Setting DHTLeft
-            ' writes Value back.
-            DHTLeft = (value - Min) / (Max - Min) * DHTMaxLeft
+            ' E.g. Min 0, Max 100, value 50 and DHTMaxLeft 200 give a slider left of 100. As in
+            ' ScrollLeft, MyLeft is set directly, so Value is the one asked for.
+            MyLeft = (value - Min) / (Max - Min) * DHTMaxLeft
+            Me.Value = value
         End If
     End Sub
     Public Property DHTLeft() As Integer

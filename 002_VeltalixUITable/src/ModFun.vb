@@ -21,8 +21,10 @@ Module ModFun
             ' is kept, so style and unit revert to defaults.
             Do While GetWordWidth(TheWord, NewFont) > TheWidth And NewFontSize > 4
                 NewFontSize -= 0.1
+                NewFont.Dispose()
                 NewFont = New Font(TheFont.FontFamily, NewFontSize)
             Loop
+            NewFont.Dispose()
         End Using
         Return New Font(TheFont.FontFamily, NewFontSize)
     End Function

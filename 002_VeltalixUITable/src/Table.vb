@@ -409,7 +409,7 @@ Partial Public Class Table
                 g.DrawLine(Pens.Black, nLeft + x, location.Y, nLeft + x, location.Y + MyHeadsHeight)
                 If MyColumns(j).Items.Count > 0 And MyColumns(j).IsMoney = False Then
                     '画多重头(递归）,2为该列表的深度，表头的深度-1
-                    ColumnsPrint(g, Me.MyColumns(j).Items, nLeft, y, MyColumns(j).Depth - 1)
+                    ColumnsPrint(g, Me.MyColumns(j).Items, nLeft, location.Y + y, MyColumns(j).Depth - 1, r)
                 Else
                     y = MyHeadsHeight
                     '最后一列与表头之间的线，盖住了表头，Y是需要修改的地方
@@ -434,45 +434,20 @@ Partial Public Class Table
         For j = 0 To MyColumnSubs.Count - 1 '列
             If MyColumnSubs(j).Column.Visible Then
                 x = CInt(MyColumnSubs(j).Column.PrintWidth * r)
-                '该列是当前滚动后可显示的列,一部分在可显示内
-                If MyColumnSubs(j).Left + MyColumnSubs(j).Width > MyHScroll.Value And _
-                    MyColumnSubs(j).Left < MyHScroll.Value + MyTableRect.Width Then
-                    nLeft = BaseLeft
-                    newtop = location.Y + MyHeadsHeight
-                    ' newtop advances only for rows that exist, so the statistics line lands right
-                    ' below the last printed row.
-                    For i = start To start + lines - 1
-                        If i < MyRows.Count Then '还有行要画吗？
-                            If MyColumnSubs(j).IsMoney Then
-                                '保证有两位小数
-                                NewWord = Format(MyRows(i)(j).ValueAsDouble, "0.00")
-                                g.DrawString(NewWord, sf, Brushes.Black, nLeft + x - GetWordWidth(NewWord, sf) - 3, newtop + LnHW)
-                            Else
-                                f = GetSmallFont(MyRows(i)(j).Value, sf, x)
-                                NewWord = MyRows(i)(j).Value
-                                '使用自己的
-                                Select Case MyColumnSubs(j).Column.Align - 1
-                                    Case HorizontalAlignment.Center - 1
-                                        g.DrawString(NewWord, f, Brushes.Black, nLeft + (x - GetWordWidth(NewWord, f)) \ 2, newtop + LnHW)
-                                    Case HorizontalAlignment.Right - 1
-                                        g.DrawString(NewWord, f, Brushes.Black, nLeft + x - GetWordWidth(NewWord, f) - 3, newtop + LnHW)
-                                    Case Else
-                                        g.DrawString(NewWord, f, Brushes.Black, nLeft + 3, newtop + LnHW)
-                                End Select
-                            End If
-                            newtop = newtop + UnitHeight
-                        End If
-                    Next i
-                    '画统计行
-                    If StatisticsPrint Then
-                        '此处没有对齐方式
+                ' Every visible column is printed, wherever the grid is scrolled on screen.
+                nLeft = BaseLeft
+                newtop = location.Y + MyHeadsHeight
+                ' newtop advances only for rows that exist, so the statistics line lands right
+                ' below the last printed row.
+                For i = start To start + lines - 1
+                    If i < MyRows.Count Then '还有行要画吗？
                         If MyColumnSubs(j).IsMoney Then
                             '保证有两位小数
-                            NewWord = IIf(_StatisticsRow(j).Value = "", "", Format(_StatisticsRow(j).ValueAsDouble, "0.00"))
+                            NewWord = Format(MyRows(i)(j).ValueAsDouble, "0.00")
                             g.DrawString(NewWord, sf, Brushes.Black, nLeft + x - GetWordWidth(NewWord, sf) - 3, newtop + LnHW)
                         Else
-                            f = GetSmallFont(_StatisticsRow(j).Value, sf, x)
-                            NewWord = _StatisticsRow(j).Value
+                            f = GetSmallFont(MyRows(i)(j).Value, sf, x)
+                            NewWord = MyRows(i)(j).Value
                             '使用自己的
                             Select Case MyColumnSubs(j).Column.Align - 1
                                 Case HorizontalAlignment.Center - 1
@@ -483,9 +458,31 @@ Partial Public Class Table
                                     g.DrawString(NewWord, f, Brushes.Black, nLeft + 3, newtop + LnHW)
                             End Select
                         End If
+                        newtop = newtop + UnitHeight
                     End If
-                    BaseLeft += x
+                Next i
+                '画统计行
+                If StatisticsPrint Then
+                    '此处没有对齐方式
+                    If MyColumnSubs(j).IsMoney Then
+                        '保证有两位小数
+                        NewWord = IIf(_StatisticsRow(j).Value = "", "", Format(_StatisticsRow(j).ValueAsDouble, "0.00"))
+                        g.DrawString(NewWord, sf, Brushes.Black, nLeft + x - GetWordWidth(NewWord, sf) - 3, newtop + LnHW)
+                    Else
+                        f = GetSmallFont(_StatisticsRow(j).Value, sf, x)
+                        NewWord = _StatisticsRow(j).Value
+                        '使用自己的
+                        Select Case MyColumnSubs(j).Column.Align - 1
+                            Case HorizontalAlignment.Center - 1
+                                g.DrawString(NewWord, f, Brushes.Black, nLeft + (x - GetWordWidth(NewWord, f)) \ 2, newtop + LnHW)
+                            Case HorizontalAlignment.Right - 1
+                                g.DrawString(NewWord, f, Brushes.Black, nLeft + x - GetWordWidth(NewWord, f) - 3, newtop + LnHW)
+                            Case Else
+                                g.DrawString(NewWord, f, Brushes.Black, nLeft + 3, newtop + LnHW)
+                        End Select
+                    End If
                 End If
+                BaseLeft += x
             End If
         Next j
         ' The height used, in device units: header plus c rows. With a 40 px header, c = 21 and
@@ -909,10 +906,10 @@ Partial Public Class Table
         '仅用于绘制
         Dim Ls As Integer = Left
         For i As Integer = 0 To TheColumns.Count - 1
-            ' A money column always becomes a single leaf, even if it has Items. This matches
-            ' RePaint, which draws a money header as one block with digit cells and never descends
-            ' into its Items.
-            If TheColumns(i).IsMoney Then
+            ' A visible money column always becomes a single leaf, even if it has Items. This
+            ' matches RePaint, which draws a money header as one block with digit cells and never
+            ' descends into its Items. A hidden one is added as below, with width 0.
+            If TheColumns(i).IsMoney AndAlso TheColumns(i).Visible Then
                 MyColumnSubs.Add(TheColumns(i).Name, Ls, TheColumns(i).Width, CStr(TheColumns(i).IsMoney), TheColumns(i))
             ElseIf TheColumns(i).Visible Then
                 If TheColumns(i).Items.Count > 0 Then
@@ -1131,7 +1128,7 @@ Partial Public Class Table
     ''' so every branch ends at the header bottom.
     ''' </summary>
     Private Sub ColumnsPrint(ByVal g As Graphics, ByVal TheColumns As ColumnCollection, _
-        ByVal Left As Integer, ByVal Top As Integer, ByVal Depth As Integer)
+        ByVal Left As Integer, ByVal Top As Integer, ByVal Depth As Integer, Optional ByVal r As Double = 0)
         '按列获取属性，递归调用,Left与X左边的点（关系），Top下边的是Y
         Dim nLeft As Integer = Left
         Dim hh As Integer
@@ -1142,8 +1139,11 @@ Partial Public Class Table
         Dim i As Integer
 
         For tble = 0 To TheColumns.Count - 1
+            ' On screen (no r) a column's Width; in print its PrintWidth at the print scale r, as
+            ' PrintOutput prints the top-level columns.
+            Dim w As Integer = If(r = 0, TheColumns(tble).Width, CInt(TheColumns(tble).PrintWidth * r))
             hh = HeadUnitHeight
-            g.DrawLine(New Pen(MyHeadLineColor), nLeft, Top, nLeft + TheColumns(tble).Width, Top)
+            g.DrawLine(New Pen(MyHeadLineColor), nLeft, Top, nLeft + w, Top)
             nWidth = GetWordWidth(TheColumns(tble).Text, MyFont)
             nHeight = GetWordHeight(MyFont)
             If TheColumns(tble).IsMoney Then
@@ -1158,8 +1158,8 @@ Partial Public Class Table
 
                 C2 = 15
 
-                g.DrawString(TheColumns(tble).Text, MyFont, Brushes.Black, nLeft + ((TheColumns(tble).Width - nWidth) \ 2), Top + (hh - C2 - nHeight) \ 2)
-                g.DrawLine(New Pen(MyHeadLineColor), nLeft, C1, nLeft + TheColumns(tble).Width, C1)
+                g.DrawString(TheColumns(tble).Text, MyFont, Brushes.Black, nLeft + ((w - nWidth) \ 2), Top + (hh - C2 - nHeight) \ 2)
+                g.DrawLine(New Pen(MyHeadLineColor), nLeft, C1, nLeft + w, C1)
                 '画钻探时画的表头
                 p = "亿千百十万千百十元角分"
                 For i = 0 To 10
@@ -1169,14 +1169,14 @@ Partial Public Class Table
             Else
                 If TheColumns(tble).Items.Count > 0 Then
                     '画多重头(递归）,2为该列表的深度，表头的深度-1
-                    ColumnsPrint(g, TheColumns(tble).Items, nLeft, Top + HeadUnitHeight, TheColumns(tble).Depth - 1)
+                    ColumnsPrint(g, TheColumns(tble).Items, nLeft, Top + HeadUnitHeight, TheColumns(tble).Depth - 1, r)
                 Else
                     hh = HeadUnitHeight * Depth
                 End If
-                g.DrawString(TheColumns(tble).Text, MyFont, Brushes.Black, nLeft + ((TheColumns(tble).Width - nWidth) \ 2), Top + (hh - nHeight) \ 2)
+                g.DrawString(TheColumns(tble).Text, MyFont, Brushes.Black, nLeft + ((w - nWidth) \ 2), Top + (hh - nHeight) \ 2)
             End If
-            g.DrawLine(New Pen(MyHeadLineColor), nLeft + TheColumns(tble).Width, Top, nLeft + TheColumns(tble).Width, Top + hh)
-            nLeft = nLeft + TheColumns(tble).Width
+            g.DrawLine(New Pen(MyHeadLineColor), nLeft + w, Top, nLeft + w, Top + hh)
+            nLeft = nLeft + w
         Next tble
     End Sub
 

@@ -29,9 +29,10 @@ Public Class VerticalScroll
     Public Overrides Sub SetScroll(ByVal value As Integer)
         MyBase.SetScroll(value)
         If Max <> Min Then
-            ' Skipped when Max equals Min, which would divide by zero. The DHTTop setter then
-            ' recomputes Value from the rounded top.
-            DHTTop = ((value - Min) / (Max - Min)) * DHTMaxTop
+            ' Skipped when Max equals Min, which would divide by zero. As in ScrollUp, MyTop is
+            ' set directly, so Value is the one asked for.
+            Me.MyTop = ((value - Min) / (Max - Min)) * DHTMaxTop
+            Me.Value = value
         End If
     End Sub
 

@@ -56,16 +56,16 @@ Partial Public Class ViewTable
                 End If
             Case Keys.Left
                 Dim NI As Integer = GetBeforeColumnIndex(CI)
-                ' Moves one column left only when GetBeforeColumnIndex reports a lower index.
+                ' Moves to that column only when GetBeforeColumnIndex reports a lower index.
                 If NI < CI Then
-                    Me.ItemSelect(CI - 1, RI, TableEventArgs.EventFromType.KeyPress)
+                    Me.ItemSelect(NI, RI, TableEventArgs.EventFromType.KeyPress)
                     e.SuppressKeyPress = True
                 End If
             Case Keys.Right
                 Dim NI As Integer = GetNextColumnIndex(CI)
 
                 If NI > CI Then
-                    Me.ItemSelect(CI + 1, RI, TableEventArgs.EventFromType.KeyPress)
+                    Me.ItemSelect(NI, RI, TableEventArgs.EventFromType.KeyPress)
                     e.SuppressKeyPress = True
                 End If
             Case Else

@@ -53,10 +53,10 @@ Partial Public Class Json
                 str = Me.Name + ":" + value
             Else
                 Dim num As Double = 0
-                If Double.TryParse(value, num) = True Then
+                If Double.TryParse(value, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, num) = True Then
                     str = Me.Name + ":" + value
                 Else
-                    str = Me.Name + ":" + """" + value + """"
+                    str = Me.Name + ":" + """" + value.Replace("""", "\""") + """"
                 End If
             End If
             Return str

@@ -63,6 +63,10 @@ Public Class Json
                     Else
                         ckzt = True
                     End If
+                Case """"c
+                    ' Only an escaped quote reaches here.
+                    value += str(i)
+                    ckzt = False
                 Case "n"c
                     If ckzt Then
                         value += vbNewLine
@@ -120,7 +124,12 @@ Public Class Json
                             TmpKeyValue += str1
                         End If
                     Case """"
-                        QuoteBoo = Not QuoteBoo
+                        ' A quote after an odd run of '\' inside a quoted value is part of it.
+                        If QuoteBoo And (TmpKeyValue.Length - TmpKeyValue.TrimEnd("\"c).Length) Mod 2 = 1 Then
+                            TmpKeyValue += str1
+                        Else
+                            QuoteBoo = Not QuoteBoo
+                        End If
                     Case " "
                         If QuoteBoo = True Or ArrayBoo Then
                             TmpKeyValue += " "

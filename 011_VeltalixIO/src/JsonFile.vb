@@ -44,7 +44,7 @@ Public Class JsonFile
                 Me.LoadFromString(SettingsFileName)
             End Using
         Else
-            Dim TmpDirectory As String = System.IO.Path.GetDirectoryName(MyPath)
+            Dim TmpDirectory As String = System.IO.Path.GetDirectoryName(System.IO.Path.GetFullPath(MyPath))
             If Directory.Exists(TmpDirectory) = False Then Directory.CreateDirectory(TmpDirectory)
             MyBase.Object.Items("Ver").Value = "1.0"
             Me.SaveToFile()

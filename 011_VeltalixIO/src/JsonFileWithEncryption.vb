@@ -44,7 +44,7 @@ Public Class JsonFileWithEncryption
                 Me.LoadFromString(SettingsFileName)
             End Using
         Else
-            Dim TmpDirectory As String = System.IO.Path.GetDirectoryName(MyBase.Path)
+            Dim TmpDirectory As String = System.IO.Path.GetDirectoryName(System.IO.Path.GetFullPath(MyBase.Path))
             If Directory.Exists(TmpDirectory) = False Then Directory.CreateDirectory(TmpDirectory)
             MyBase.Object.Items("Ver").Value = "1.0"
             Me.SaveToFile()

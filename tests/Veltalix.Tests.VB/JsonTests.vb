@@ -13,8 +13,12 @@ Public Class JsonTests
         Assert.Equal("a" & vbCrLf & "b", j.Objects("Client").Items("Note").Value)
         Assert.Equal("[1, 2]", j.Items("List").Value)
 
+        j.Items("Title").Value = "say ""hi"" "
+        j.Items("Count").Value = "1,000"
         Dim back As New Json
         back.LoadFromString(j.Object.ToString(0))
+        Assert.Equal("say ""hi"" ", back.Items("Title").Value)
+        Assert.Equal("1,000", back.Items("Count").Value)
         Assert.Equal("C:\Data\x", back.Objects("Client").Items("Path").Value)
         Assert.Equal("a" & vbCrLf & "b", back.Objects("Client").Items("Note").Value)
         Assert.Equal("2.5", back.Objects("Client").Items("Ver").Value)
@@ -35,6 +39,14 @@ Public Class JsonTests
         f.Objects("Server").Items("Host").Value = "localhost"
         f.SaveToFile()
         Assert.Equal("localhost", New JsonFile(p, Encoding.UTF8).Objects("Server").Items("Host").Value)
+        Dim cwd As String = Environment.CurrentDirectory
+        Environment.CurrentDirectory = dir
+        Try
+            Assert.NotNull(New JsonFile("b.json", Encoding.UTF8))
+            Assert.True(File.Exists(Path.Combine(dir, "b.json")))
+        Finally
+            Environment.CurrentDirectory = cwd
+        End Try
     End Sub
 
     <Fact>

@@ -44,6 +44,9 @@ Public Class TableTests
         t.Refresh()
         Assert.Equal(465, t.ColumnsWidth)
         Assert.Equal(t.HeadUnitHeight * 2, t.HeadsHeight)
+        t.Columns("Total").Visible = False
+        t.UpdateColumns()
+        Assert.Equal(0, t.ColumnSubs("Total").Width)
     End Sub
 
     <Fact>
@@ -59,6 +62,33 @@ Public Class TableTests
         Assert.Equal(2, t.SelectedColumnIndex)
         Assert.Equal(1, t.SelectedRowIndex)
         Assert.Equal(New Point() {New Point(1, 0), New Point(1, 1), New Point(2, 1)}, seen.ToArray())
+        ' A hidden column is stepped over both ways.
+        t.Columns("Amount").Visible = False
+        PressKey(box, Keys.Right)
+        Assert.Equal(4, t.SelectedColumnIndex)
+        PressKey(box, Keys.Left)
+        Assert.Equal(2, t.SelectedColumnIndex)
+    End Sub
+
+    <Fact>
+    Public Sub ScrollBarsTakeTheValueTheyAreSetTo()
+        Dim h As New HorizontalScroll With {.Size = New Size(47, 17), .Min = 0, .Max = 100}
+        h.SetScroll(34)
+        Assert.Equal(34, h.Value)
+        Dim v As New VerticalScroll With {.Size = New Size(17, 200), .Min = 0, .Max = 100}
+        v.Slider = v.DHTBackgroundHeight
+        v.SetScroll(50)
+        Assert.Equal(50, v.Value)
+    End Sub
+
+    <Fact>
+    Public Sub ThePopupListFramesTheWholeControlOnAPartialRepaint()
+        Dim list As New DataTableList With {.Size = New Size(120, 80)}
+        Using bmp As New Bitmap(120, 80), g As Graphics = Graphics.FromImage(bmp)
+            GetType(Control).GetMethod("OnPaint", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(list, New Object() {New PaintEventArgs(g, New Rectangle(0, 0, 20, 20))})
+            Assert.Equal(Color.Orange.ToArgb(), bmp.GetPixel(119, 40).ToArgb())
+            Assert.Equal(Color.Orange.ToArgb(), bmp.GetPixel(60, 79).ToArgb())
+        End Using
     End Sub
 
     <Fact>
@@ -95,6 +125,7 @@ Public Class TableTests
         Dim t = NewGrid(New ViewTable)
         t.Rows(0)("Name").Value = "Tea"
         t.Rows(0)("Total").Value = "12.5"
+        t.Size = New Size(150, 300)   ' Amount and Total lie off the screen; they print all the same
         Using bmp As New Bitmap(800, 400), g As Graphics = Graphics.FromImage(bmp)
             g.Clear(Color.White)
             Dim h As Integer = t.PrintOutput(g, New Point(10, 10), 0, 2, t.ColumnsWidth, True)
@@ -106,6 +137,15 @@ Public Class TableTests
                 Next
             Next
             Assert.True(inked > 500)
+            Dim total As Integer = 0
+            For y As Integer = 10 + t.HeadsHeight + 2 To 10 + t.HeadsHeight + t.UnitHeight - 2
+                For x As Integer = 10 + 302 To 10 + 463
+                    If bmp.GetPixel(x, y).R < 128 Then total += 1
+                Next
+            Next
+            Assert.True(total > 10)
+            ' The group's own header ends where its sub-columns' begin, measured from the location.
+            Assert.True(bmp.GetPixel(60, 10 + t.HeadUnitHeight).R < 128)
         End Using
     End Sub
 
