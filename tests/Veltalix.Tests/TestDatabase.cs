@@ -16,7 +16,7 @@ static class TestDatabase
     /// <summary>A copy of the host's output folder, as the build leaves it.</summary>
     public static string HostFolder()
     {
-        string built = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../008_ixvodex/src/bin/Debug"));
+        string built = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../ixvodex/bin/Debug"));
         string copy = Path.Combine(Path.GetTempPath(), "ixvodex-" + Guid.NewGuid().ToString("N")) + Path.DirectorySeparatorChar;
         foreach (string f in Directory.GetFiles(built, "*", SearchOption.AllDirectories))
         {
