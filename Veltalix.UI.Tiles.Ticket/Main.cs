@@ -13,8 +13,8 @@ namespace Veltalix.UI.Tiles.Ticket
 			return getDirectory(DirName);
 		}
 
-		PTTicket c01;
-		THTicket c02;
+		PTTicket ptTicket;
+		THTicket thTicket;
 
 		public override void Init()
 		{
@@ -22,17 +22,17 @@ namespace Veltalix.UI.Tiles.Ticket
 
 			Logo = Properties.Resources.Logo;
 
-			c01 = new PTTicket();
-			c01.MainTiles = this;
-			c01.ConnStr = getConnectionVariable("String");
-			c01.Init();
-			MainPanel.Muds.Add("C01", "销售开票", Properties.Resources.Logo, c01);
+			ptTicket = new PTTicket();
+			ptTicket.MainTiles = this;
+			ptTicket.ConnStr = getConnectionVariable("String");
+			ptTicket.Init();
+			MainPanel.Muds.Add("C01", "销售开票", Properties.Resources.Logo, ptTicket);
 
-			c02 = new THTicket();
-			c02.MainTiles = this;
-			c02.ConnStr = getConnectionVariable("String");
-			c02.Init();
-			MainPanel.Muds.Add("C02", "销售退货", Properties.Resources.Logo, c02);
+			thTicket = new THTicket();
+			thTicket.MainTiles = this;
+			thTicket.ConnStr = getConnectionVariable("String");
+			thTicket.Init();
+			MainPanel.Muds.Add("C02", "销售退货", Properties.Resources.Logo, thTicket);
 
 			MainPanel.MudSelect(0);
 		}

@@ -344,46 +344,46 @@ namespace Veltalix.UI.Tiles.Ticket
             Font F1 = new Font("宋体", 10.5f, FontStyle.Bold);
 
             int HeightCurrent = e.VerticalPosition;
-            int HeightLeft = PVD.PageLeft;
+            int PageLeft = PVD.PageLeft;
 
             Graphics g = e.Graphics;
 
-            g.DrawString("日期：" + Veltalix.Time.Source(this.txtDateTimePicker.Value).toCommonFormatDateString, F, Brushes.Black, HeightLeft, e.VerticalPosition);
+            g.DrawString("日期：" + Veltalix.Time.Source(this.txtDateTimePicker.Value).toCommonFormatDateString, F, Brushes.Black, PageLeft, e.VerticalPosition);
 
             string CodeTemp = "单号：" + this.txtTicketNumber.Text.Trim();
-            g.DrawString(CodeTemp, F, Brushes.Black, PVD.PageWidth - HeightLeft - g.MeasureString(CodeTemp, F).Width, e.VerticalPosition);
+            g.DrawString(CodeTemp, F, Brushes.Black, PVD.PageWidth - PageLeft - g.MeasureString(CodeTemp, F).Width, e.VerticalPosition);
 
             e.VerticalPosition += 20;
 
             string W = "客户：" + this.txtClientName.Text.Trim();
             if (this.txtClientTel.Text.Trim() != "") W += "  联系方式：" + this.txtClientTel.Text.Trim();
             if (this.txtClientAddress.Text.Trim() != "") W += " 地址：" + this.txtClientAddress.Text.Trim();
-            g.DrawString(W, F, Brushes.Black, HeightLeft, e.VerticalPosition);
+            g.DrawString(W, F, Brushes.Black, PageLeft, e.VerticalPosition);
 
             e.VerticalPosition += 20;
 
-            e.VerticalPosition += this.DataTable.PrintOutput(e.Graphics, new Point(HeightLeft, e.VerticalPosition), (e.Page - 1) * e.RowCount, e.RowCount, PVD.PageWidth - PVD.PageLeft * 2, false);
+            e.VerticalPosition += this.DataTable.PrintOutput(e.Graphics, new Point(PageLeft, e.VerticalPosition), (e.Page - 1) * e.RowCount, e.RowCount, PVD.PageWidth - PVD.PageLeft * 2, false);
 
             if (e.Page == PVD.PageCount)
             {
                 #region 最后一页
 
                 Int32 i = (PVD.PageWidth - 200) / 3;
-                g.DrawString("合计信息", F1, Brushes.Black, HeightLeft + 5, e.VerticalPosition + 7);
-                g.DrawString("数量：" + this.DataTable.Statistics["Amount"].ValueAsDouble, F1, Brushes.Black, HeightLeft + i, e.VerticalPosition + 7);
-                g.DrawString("应收金额：" + Veltalix.Double.Source(this.txtTotalFinal.Text.Trim()).toMoney, F1, Brushes.Black, HeightLeft + i * 2, e.VerticalPosition + 7);
-                g.DrawString("实收金额：" + Veltalix.Double.Source(this.txtCash.Text.Trim()).toMoney, F1, Brushes.Black, HeightLeft + i * 3, e.VerticalPosition + 7);
+                g.DrawString("合计信息", F1, Brushes.Black, PageLeft + 5, e.VerticalPosition + 7);
+                g.DrawString("数量：" + this.DataTable.Statistics["Amount"].ValueAsDouble, F1, Brushes.Black, PageLeft + i, e.VerticalPosition + 7);
+                g.DrawString("应收金额：" + Veltalix.Double.Source(this.txtTotalFinal.Text.Trim()).toMoney, F1, Brushes.Black, PageLeft + i * 2, e.VerticalPosition + 7);
+                g.DrawString("实收金额：" + Veltalix.Double.Source(this.txtCash.Text.Trim()).toMoney, F1, Brushes.Black, PageLeft + i * 3, e.VerticalPosition + 7);
 
                 #endregion
             }
             else
             {
                 string P = "当前第" + e.Page + "/" + PVD.PageCount + "页，后接下一页>>";
-                g.DrawString(P, F1, Brushes.Black, PVD.PageWidth - HeightLeft - g.MeasureString(P, F1).Width, e.VerticalPosition + 7);
+                g.DrawString(P, F1, Brushes.Black, PVD.PageWidth - PageLeft - g.MeasureString(P, F1).Width, e.VerticalPosition + 7);
             }
 
             e.VerticalPosition += 28;
-            g.DrawLine(Pens.Black, HeightLeft, e.VerticalPosition, PVD.PageWidth - HeightLeft, e.VerticalPosition);
+            g.DrawLine(Pens.Black, PageLeft, e.VerticalPosition, PVD.PageWidth - PageLeft, e.VerticalPosition);
         }
 
         //打印页面初始化

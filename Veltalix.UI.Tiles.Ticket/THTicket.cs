@@ -1,14 +1,11 @@
 using System;
-using System.Data;
 using System.Windows.Forms;
 using Veltalix;
 using Veltalix.UI;
 using Veltalix.Data;
 using Veltalix.Data.Tables;
-using Veltalix.UI.Tiles;
 using Veltalix.UI.Table;
 using Veltalix.UI.Ticket;
-using WELVIREL.Word;
 
 namespace Veltalix.UI.Tiles.Ticket
 {
