@@ -653,7 +653,7 @@ Partial Public Class Table
         Dim StartRow As Integer
         Dim ThisRowCount As Integer
         Dim p As String
-        Dim tble As Integer
+        Dim TotalWidth As Integer
         Dim k As Integer
         Dim Fh As Integer
         Dim newleft As Integer
@@ -700,7 +700,7 @@ Partial Public Class Table
                 End If
 
                 '用表的范围画表头------------------------------------------------------------------------
-                tble = 0
+                TotalWidth = 0
                 newleft = 0
                 '遍历所有可显示的顶级列，加上列表要显示所有列的宽度
                 For j = 0 To MyColumns.Count - 1
@@ -741,34 +741,34 @@ Partial Public Class Table
                             End If
                         End If
                         newleft = newleft + MyColumns(j).Width
-                        tble = tble + MyColumns(j).Width
+                        TotalWidth = TotalWidth + MyColumns(j).Width
                     End If
                 Next
 
                 '重新指定宽度
-                If MyColumnsWidth <> tble Then
-                    MyColumnsWidth = tble
+                If MyColumnsWidth <> TotalWidth Then
+                    MyColumnsWidth = TotalWidth
                 End If
 
 
                 '用被表的范围画空行----------------------------------------------------------------------
-                Dim I_time As Integer
+                Dim LineCount As Integer
 
                 '得到可以绘制的行数从MyHeadsHeight+UnitHeight变量到myitemrect.height/unitheight个数
-                I_time = 0
+                LineCount = 0
                 ' Counts the full row slots between the header and the bottom. One UnitHeight is
                 ' held back when the statistics row is shown. For Height 300, a 16 px scrollbar,
                 ' UnitHeight 20, a 40 px header and statistics shown, C2 is 262 and C1 runs 60, 80
-                ' … 260, giving 11 slots. I_time then feeds RePaintScroll as the visible row
+                ' … 260, giving 11 slots. LineCount then feeds RePaintScroll as the visible row
                 ' count.
                 C2 = IIf(StatisticsVisiable, Me.Height - MyHScroll.Height - UnitHeight - 2, Me.Height - MyHScroll.Height - 2)
                 For C1 = MyHeadsHeight + Me.UnitHeight To C2 Step UnitHeight
                     ' Highlights the slot whose row index equals the selected row.
-                    If I_time + MyVScroll.Value = MyRowIndex Then
+                    If LineCount + MyVScroll.Value = MyRowIndex Then
                         G.FillRectangle(New SolidBrush(_SelectRowColors.BackgroundColor), 0, C1 - Me.UnitHeight + 1, MyTableRect.Width, UnitHeight - 1)
                     End If
                     G.DrawLine(New Pen(MyGirdLineColor), 0, C1, Me.Width - 1, C1)
-                    I_time += 1
+                    LineCount += 1
                 Next
 
                 If StatisticsVisiable Then
@@ -779,10 +779,10 @@ Partial Public Class Table
                         G.FillRectangle(New SolidBrush(StatisticsBarColors.BackgroundColor), MyColumnsWidth, Me.Height - MyHScroll.Height - UnitHeight, Me.Width - MyColumnsWidth - 1, UnitHeight)
                     End If
                 End If
-                If MyDrawLines <> I_time Then MyDrawLines = I_time
+                If MyDrawLines <> LineCount Then MyDrawLines = LineCount
 
                 StartRow = MyVScroll.Value
-                ThisRowCount = I_time
+                ThisRowCount = LineCount
 
                 ' Clamps the count to the rows that remain below the scroll position.
                 If StartRow + ThisRowCount > MyRows.Count Then ThisRowCount = MyRows.Count - StartRow
@@ -889,7 +889,7 @@ Partial Public Class Table
                 G.DrawLine(New Pen(MyBorderColor), 0, 0, 0, Me.Height - 1)
                 G.DrawLine(New Pen(MyBorderColor), Me.Width - 1, 0, Me.Width - 1, Me.Height - 1)
                 '绘制滚动条
-                Me.RePaintScroll(G, I_time)
+                Me.RePaintScroll(G, LineCount)
             End Using
             eg.DrawImageUnscaled(MyMySelf, 0, 0)
         End Using
@@ -1134,19 +1134,19 @@ Partial Public Class Table
         Dim hh As Integer
         Dim nWidth As Integer
         Dim nHeight As Integer
-        Dim tble As Integer
+        Dim TotalWidth As Integer
         Dim p As String
         Dim i As Integer
 
-        For tble = 0 To TheColumns.Count - 1
+        For TotalWidth = 0 To TheColumns.Count - 1
             ' On screen (no r) a column's Width; in print its PrintWidth at the print scale r, as
             ' PrintOutput prints the top-level columns.
-            Dim w As Integer = If(r = 0, TheColumns(tble).Width, CInt(TheColumns(tble).PrintWidth * r))
+            Dim w As Integer = If(r = 0, TheColumns(TotalWidth).Width, CInt(TheColumns(TotalWidth).PrintWidth * r))
             hh = HeadUnitHeight
             g.DrawLine(New Pen(MyHeadLineColor), nLeft, Top, nLeft + w, Top)
-            nWidth = GetWordWidth(TheColumns(tble).Text, MyFont)
+            nWidth = GetWordWidth(TheColumns(TotalWidth).Text, MyFont)
             nHeight = GetWordHeight(MyFont)
-            If TheColumns(tble).IsMoney Then
+            If TheColumns(TotalWidth).IsMoney Then
                 ' A nested money column fills the remaining levels and keeps the 15 px label strip
                 ' at its bottom.
                 hh = HeadUnitHeight * Depth
@@ -1158,7 +1158,7 @@ Partial Public Class Table
 
                 C2 = 15
 
-                g.DrawString(TheColumns(tble).Text, MyFont, Brushes.Black, nLeft + ((w - nWidth) \ 2), Top + (hh - C2 - nHeight) \ 2)
+                g.DrawString(TheColumns(TotalWidth).Text, MyFont, Brushes.Black, nLeft + ((w - nWidth) \ 2), Top + (hh - C2 - nHeight) \ 2)
                 g.DrawLine(New Pen(MyHeadLineColor), nLeft, C1, nLeft + w, C1)
                 '画钻探时画的表头
                 p = "亿千百十万千百十元角分"
@@ -1167,17 +1167,17 @@ Partial Public Class Table
                     g.DrawLine(New Pen(MyHeadLineColor), nLeft + (i + 1) * 15, C1 + 1, nLeft + (i + 1) * 15, Top + hh)
                 Next
             Else
-                If TheColumns(tble).Items.Count > 0 Then
+                If TheColumns(TotalWidth).Items.Count > 0 Then
                     '画多重头(递归）,2为该列表的深度，表头的深度-1
-                    ColumnsPrint(g, TheColumns(tble).Items, nLeft, Top + HeadUnitHeight, TheColumns(tble).Depth - 1, r)
+                    ColumnsPrint(g, TheColumns(TotalWidth).Items, nLeft, Top + HeadUnitHeight, TheColumns(TotalWidth).Depth - 1, r)
                 Else
                     hh = HeadUnitHeight * Depth
                 End If
-                g.DrawString(TheColumns(tble).Text, MyFont, Brushes.Black, nLeft + ((w - nWidth) \ 2), Top + (hh - nHeight) \ 2)
+                g.DrawString(TheColumns(TotalWidth).Text, MyFont, Brushes.Black, nLeft + ((w - nWidth) \ 2), Top + (hh - nHeight) \ 2)
             End If
             g.DrawLine(New Pen(MyHeadLineColor), nLeft + w, Top, nLeft + w, Top + hh)
             nLeft = nLeft + w
-        Next tble
+        Next TotalWidth
     End Sub
 
     '注意窗体的焦点必须设置好,这是把鼠标单击，窗体等作为获得焦点的信号
