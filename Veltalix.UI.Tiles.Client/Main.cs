@@ -12,18 +12,18 @@ namespace Veltalix.UI.Tiles.Client
     /// </summary>
     public class Main : Base
     {
-        private KHLB c01;
+        private KHLB clientList;
 
         public override void Init()
         {
             base.Init();
             Logo = Properties.Resources.Logo;
 
-            c01 = new KHLB();
-            c01.ConnStr = getConnectionVariable("String");
-            c01.Init();
+            clientList = new KHLB();
+            clientList.ConnStr = getConnectionVariable("String");
+            clientList.Init();
 
-            MainPanel.Muds.Add("M01", "客户列表", Properties.Resources.Logo, c01);
+            MainPanel.Muds.Add("M01", "客户列表", Properties.Resources.Logo, clientList);
             MainPanel.MudSelect(0);
         }
 
@@ -35,7 +35,7 @@ namespace Veltalix.UI.Tiles.Client
         public override void Destroy()
         {
             base.Destroy();
-            c01.Destroy();
+            clientList.Destroy();
         }
     }
 }

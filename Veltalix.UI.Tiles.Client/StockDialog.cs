@@ -17,12 +17,12 @@ namespace Veltalix.UI.Tiles.Client
         /// Holds the client id passed to Init; every ledger entry and the final recalculation are
         /// keyed on it.
         /// </summary>
-        private long _ProductID = 0;
+        private long _ClientID = 0;
         /// <summary>
         /// Amount owed as loaded by Init; it is never updated afterwards, so the remaining figure
         /// is always derived from this baseline.
         /// </summary>
-        private double _PStock = 0;
+        private double _Payables = 0;
         private string _ConnStr;
         public StockDialog()
         {
@@ -40,22 +40,22 @@ namespace Veltalix.UI.Tiles.Client
         /// Reads the client once, showing its name and stored payables; the remaining box starts
         /// equal to that payables value.
         /// </summary>
-        public void Init(long pid)
+        public void Init(long clientID)
         {
-            _ProductID = pid;
+            _ClientID = clientID;
             using (Veltalix.Data.Tables.Client.ExecutionExp ee = new Data.Tables.Client.ExecutionExp(_ConnStr))
             {
-                ee.GetDataByID(pid);
+                ee.GetDataByID(clientID);
                 label2.Text = ee.Structure.Name;
-                _PStock = ee.Structure.Payables;
+                _Payables = ee.Structure.Payables;
             }
-            this.editPanel1.Text = _PStock.ToString();
+            this.editPanel1.Text = _Payables.ToString();
         }
         private void button1_Click(object sender, EventArgs e)
         {
             string summary = this.editPanel2.Text.Trim();
-            string pname=this.label2.Text;
-            double stockDown = Veltalix.String.Source(editPanel3.Text.Trim()).toDouble;
+            string clientName=this.label2.Text;
+            double writeOff = Veltalix.String.Source(editPanel3.Text.Trim()).toDouble;
             double paid = Veltalix.String.Source(editPanel4.Text.Trim()).toDouble;
             if (summary == "")
             {
@@ -64,20 +64,20 @@ namespace Veltalix.UI.Tiles.Client
             }
             // Rejecting the case where both amounts are zero guarantees that at least one entry is
             // written before recalculation.
-            if (stockDown == 0 && paid == 0)
+            if (writeOff == 0 && paid == 0)
             {
                 MessageBox.Show("账目减免和支付金额不能同时为0!");
                 return;
             }
-            if (stockDown != 0)
+            if (writeOff != 0)
             {
                 using (Veltalix.Data.Tables.ClientAccounts.Execution ea = new Data.Tables.ClientAccounts.Execution(_ConnStr))
                 {
                     ea.Structure.Date = Veltalix.Time.Now.toCommonFormatDateString;
-                    ea.Structure.ClientID = _ProductID;
+                    ea.Structure.ClientID = _ClientID;
                     // A write-off is stored as a negative payable, so writing off 50 adds -50. The
                     // user's summary goes into Remarks, while Summary gets a fixed label.
-                    ea.Structure.Payables = -stockDown;
+                    ea.Structure.Payables = -writeOff;
                     ea.Structure.Paid = 0;
                     ea.Structure.Receipt ="";
                     ea.Structure.Remarks = summary;
@@ -92,7 +92,7 @@ namespace Veltalix.UI.Tiles.Client
                 using (Veltalix.Data.Tables.ClientAccounts.Execution ea = new Data.Tables.ClientAccounts.Execution(_ConnStr))
                 {
                     ea.Structure.Date = Veltalix.Time.Now.toCommonFormatDateString;
-                    ea.Structure.ClientID = _ProductID;
+                    ea.Structure.ClientID = _ClientID;
                     // A positive amount is booked as paid. A negative amount is turned into a
                     // positive payable, so -30 gives Payables 30 and Paid 0.
                     if (paid > 0)
@@ -123,7 +123,7 @@ namespace Veltalix.UI.Tiles.Client
                     ea2.Structure.Outlay = 0;
                     ea2.Structure.Receipt ="";
                     ea2.Structure.Remarks = "";
-                    ea2.Structure.Summary = "客户["+pname+"]"+summary;
+                    ea2.Structure.Summary = "客户["+clientName+"]"+summary;
                     ea2.Structure.Time = Veltalix.Time.Now.toCommonFormatString;
                     ea2.Add();
                 }
@@ -131,7 +131,7 @@ namespace Veltalix.UI.Tiles.Client
             using (Veltalix.Data.Tables.Client.ExecutionExp ea = new Data.Tables.Client.ExecutionExp(_ConnStr))
             {
                 // Runs after the Add calls above, so the recalculation sees the new entries.
-                ea.PayablesRecalculatedByID(_ProductID);
+                ea.PayablesRecalculatedByID(_ClientID);
             }
             // Setting DialogResult closes a modal dialog and reports success to the caller.
             this.DialogResult = DialogResult.OK;
@@ -143,16 +143,16 @@ namespace Veltalix.UI.Tiles.Client
        
         private void editPanel3_TextChanged(object sender, EventArgs e)
         {
-            double stockDown = Veltalix.String.Source(editPanel3.Text.Trim()).toDouble;
+            double writeOff = Veltalix.String.Source(editPanel3.Text.Trim()).toDouble;
             double paid = Veltalix.String.Source(editPanel4.Text.Trim()).toDouble;
             // For example, owed 200, write-off 50 and paid 30 show 120.
-            this.editPanel1.Text = (_PStock - stockDown-paid).ToString();
+            this.editPanel1.Text = (_Payables - writeOff-paid).ToString();
         }
         private void editPanel4_TextChanged(object sender, EventArgs e)
         {
-            double stockDown = Veltalix.String.Source(editPanel3.Text.Trim()).toDouble;
+            double writeOff = Veltalix.String.Source(editPanel3.Text.Trim()).toDouble;
             double paid = Veltalix.String.Source(editPanel4.Text.Trim()).toDouble;
-            this.editPanel1.Text = (_PStock - stockDown-paid).ToString();
+            this.editPanel1.Text = (_Payables - writeOff-paid).ToString();
         }
         private void button2_Click(object sender, EventArgs e)
         {
