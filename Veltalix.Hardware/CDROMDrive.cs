@@ -9,7 +9,7 @@ namespace Veltalix.Hardware
         /// <summary>
         /// Manages the capabilities of a CD-ROM drive.
         /// </summary>
-        public static Win32_CDROMDrive_Collection GetWin32Win32CDROMDrives()
+        public static Win32_CDROMDrive_Collection GetWin32CDROMDrives()
         {
             Win32_CDROMDrive_Collection V_Win32_CDROMDrives = new Win32_CDROMDrive_Collection();
             ManagementClass V_ManagementClass = new ManagementClass("Win32_CDROMDrive");

@@ -8,7 +8,7 @@ namespace Veltalix.Hardware
     {
         public static Win32_Processor_Collection GetWin32Processors()
         {
-            Win32_Processor_Collection Win32_Processor_Collection = new Win32_Processor_Collection();
+            Win32_Processor_Collection processors = new Win32_Processor_Collection();
 
             ManagementClass mgmtClass = new ManagementClass("Win32_Processor");
 
@@ -66,10 +66,10 @@ namespace Veltalix.Hardware
                 iWin32_Processor.UpgradeMethod = mgmtObject.Properties["UpgradeMethod"].Value != null ? (ushort)mgmtObject.Properties["UpgradeMethod"].Value : (ushort)0;
                 iWin32_Processor.Version = mgmtObject.Properties["Version"].Value != null ? (string)mgmtObject.Properties["Version"].Value : "";
                 iWin32_Processor.VoltageCaps = (uint)(mgmtObject.Properties["VoltageCaps"].Value != null ? (uint)mgmtObject.Properties["VoltageCaps"].Value : 0);
-                Win32_Processor_Collection.Add(iWin32_Processor);
+                processors.Add(iWin32_Processor);
             }
 
-            return Win32_Processor_Collection;
+            return processors;
         }
 
         public class Win32_Processor

@@ -8,7 +8,7 @@ namespace Veltalix.Hardware
     {
         public static Win32_SoundDevice_Collection GetWin32SoundDevices()
         {
-            Win32_SoundDevice_Collection Win32_SoundDevice_Collection = new Win32_SoundDevice_Collection();
+            Win32_SoundDevice_Collection soundDevices = new Win32_SoundDevice_Collection();
 
             ManagementClass mgmtClass = new ManagementClass("Win32_SoundDevice");
 
@@ -41,10 +41,10 @@ namespace Veltalix.Hardware
                 iWin32_SoundDevice.StatusInfo = mgmtObject.Properties["StatusInfo"].Value != null ? (ushort)mgmtObject.Properties["StatusInfo"].Value : (ushort)0;
                 iWin32_SoundDevice.SystemCreationClassName = mgmtObject.Properties["SystemCreationClassName"].Value != null ? (string)mgmtObject.Properties["SystemCreationClassName"].Value : "";
                 iWin32_SoundDevice.SystemName = mgmtObject.Properties["SystemName"].Value != null ? (string)mgmtObject.Properties["SystemName"].Value : "";
-                Win32_SoundDevice_Collection.Add(iWin32_SoundDevice);
+                soundDevices.Add(iWin32_SoundDevice);
             }
 
-            return Win32_SoundDevice_Collection;
+            return soundDevices;
         }
 
         public class Win32_SoundDevice
