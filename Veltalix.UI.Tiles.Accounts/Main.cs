@@ -6,36 +6,36 @@ namespace Veltalix.UI.Tiles.Accounts
 {
     public class Main : Base
     {
-        private JRZM cMain;
-        private ZRLSZ c02;
-        private BYLSZ c03;
-        private SYLSZ c04;
+        private JRZM todayAccounts;
+        private ZRLSZ yesterdayLedger;
+        private BYLSZ thisMonthLedger;
+        private SYLSZ lastMonthLedger;
 
         public override void Init()
         {
             base.Init();
             this.Logo = Properties.Resources.Logo;
 
-            cMain = new JRZM();
-            cMain.ConnStr = getConnectionVariable("String");
-            cMain.Init();
+            todayAccounts = new JRZM();
+            todayAccounts.ConnStr = getConnectionVariable("String");
+            todayAccounts.Init();
 
-            c02 = new ZRLSZ();
-            c02.ConnStr = getConnectionVariable("String");
-            c02.Init();
+            yesterdayLedger = new ZRLSZ();
+            yesterdayLedger.ConnStr = getConnectionVariable("String");
+            yesterdayLedger.Init();
 
-            c03 = new BYLSZ();
-            c03.ConnStr = getConnectionVariable("String");
-            c03.Init();
+            thisMonthLedger = new BYLSZ();
+            thisMonthLedger.ConnStr = getConnectionVariable("String");
+            thisMonthLedger.Init();
 
-            c04 = new SYLSZ();
-            c04.ConnStr = getConnectionVariable("String");
-            c04.Init();
+            lastMonthLedger = new SYLSZ();
+            lastMonthLedger.ConnStr = getConnectionVariable("String");
+            lastMonthLedger.Init();
 
-            MainPanel.Muds.Add("M01", "今日账目", Properties.Resources._1501_A, cMain);
-            MainPanel.Muds.Add("M02", "昨日流水账", Properties.Resources._1501_A, c02);
-            MainPanel.Muds.Add("M03", "本月流水账", Properties.Resources._1501_A, c03);
-            MainPanel.Muds.Add("M04", "上月流水账", Properties.Resources._1501_A, c04);
+            MainPanel.Muds.Add("M01", "今日账目", Properties.Resources._1501_A, todayAccounts);
+            MainPanel.Muds.Add("M02", "昨日流水账", Properties.Resources._1501_A, yesterdayLedger);
+            MainPanel.Muds.Add("M03", "本月流水账", Properties.Resources._1501_A, thisMonthLedger);
+            MainPanel.Muds.Add("M04", "上月流水账", Properties.Resources._1501_A, lastMonthLedger);
             MainPanel.MudSelect(0);
         }
 
@@ -48,7 +48,7 @@ namespace Veltalix.UI.Tiles.Accounts
         {
             base.Destroy();
 
-            cMain.Destroy();
+            todayAccounts.Destroy();
         }
     }
 }
