@@ -16,36 +16,36 @@ namespace Veltalix.UI.Tiles.Purchase {
 			return getDirectory( DirName );
 		}
 
-		JHTH c01;
-		JH c02;
+		JHTH returnTicket;
+		JH purchaseTicket;
 		
 		public override void Init() {
 			base.Init();
 
 			Logo = Properties.Resources.Logo;
 
-            c02 = new JH();
-            c02.MainTiles = this;
-            c02.ConnStr = getConnectionVariable("String");
-            c02.Init();
+            purchaseTicket = new JH();
+            purchaseTicket.MainTiles = this;
+            purchaseTicket.ConnStr = getConnectionVariable("String");
+            purchaseTicket.Init();
             
             MainPanel.Muds.Add(
 				"C02"
 				, "进货开票"
                 , Properties.Resources.Logo
-				, c02
+				, purchaseTicket
 				);
 
-            c01 = new JHTH();
-            c01.MainTiles = this;
-            c01.ConnStr = getConnectionVariable("String");
-            c01.Init();
+            returnTicket = new JHTH();
+            returnTicket.MainTiles = this;
+            returnTicket.ConnStr = getConnectionVariable("String");
+            returnTicket.Init();
             
             MainPanel.Muds.Add(
 				"C01"
 				, "进货退货"
                 , Properties.Resources.Logo
-				, c01
+				, returnTicket
 				);
 
 			MainPanel.MudSelect( 0 );
