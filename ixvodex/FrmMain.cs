@@ -488,15 +488,15 @@ namespace ixvodex
                     bool isFind = false;
                     Assembly asTemp = Assembly.LoadFile(sFile);
 
-                    Type[] TemptemCollection = asTemp.GetTypes();
-                    for (int j = 0; j < TemptemCollection.Length; j++)
+                    Type[] plugTypes = asTemp.GetTypes();
+                    for (int j = 0; j < plugTypes.Length; j++)
                     {
-                        debug.setDebug("Check[" + TemptemCollection[j].ToString() + "]...", false,false);
-                        if (TemptemCollection[j].FullName == sMud)
+                        debug.setDebug("Check[" + plugTypes[j].ToString() + "]...", false,false);
+                        if (plugTypes[j].FullName == sMud)
                         {
                             debug.setDebug("Found...", false,false);
                             isFind = true;
-                            Veltalix.UI.Tiles.Base tiles = (Veltalix.UI.Tiles.Base)Activator.CreateInstance(TemptemCollection[j]);
+                            Veltalix.UI.Tiles.Base tiles = (Veltalix.UI.Tiles.Base)Activator.CreateInstance(plugTypes[j]);
                             tiles.LyProc += new Veltalix.UI.Tiles.Base.LyProcEventHandler(tiles_LyProc);
                             tiles.Click += new Ly.GUI.Object.MouseEventHandler(bTiles_Click);
                             tiles.TilesType = type;
