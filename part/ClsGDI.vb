@@ -6,7 +6,7 @@ Public Class ClsGDI
 
     Private MyOwner As Form
     Private MyList() As Integer
-    Private MyCatch() As Bitmap
+    Private MyCache() As Bitmap
 
     Public Sub New(ByVal owner As Form)
 
@@ -16,20 +16,20 @@ Public Class ClsGDI
     End Sub
 
 
-    Public Sub Refresh(ByVal gCatch As Bitmap)
+    Public Sub Refresh(ByVal gCache As Bitmap)
 
         ' 创建指向缓存的绘图管理
-        Using MyG As Graphics = Graphics.FromImage(gCatch)
+        Using MyG As Graphics = Graphics.FromImage(gCache)
 
             ' 清空原背景
             MyG.Clear(Color.White)
 
             ' 开始绘图
-            If MyCatch IsNot Nothing And MyList IsNot Nothing Then
+            If MyCache IsNot Nothing And MyList IsNot Nothing Then
                 For MyIndex As Integer = 0 To MyList.Length - 1
-                    ' Each entry of MyList indexes MyCatch; layers draw in list order at the
+                    ' Each entry of MyList indexes MyCache; layers draw in list order at the
                     ' origin, unscaled, so later entries cover earlier ones.
-                    MyG.DrawImageUnscaled(MyCatch(MyList(MyIndex)), 0, 0)
+                    MyG.DrawImageUnscaled(MyCache(MyList(MyIndex)), 0, 0)
                 Next
             End If
 

@@ -4,7 +4,7 @@
 Public Class Form1
 
     '定义双缓冲缓存图片
-    Private MyCatch As Bitmap
+    Private MyCache As Bitmap
 
     '定义GDI管理类
     Private MyGDI As New ClsGDI(Me)
@@ -26,8 +26,8 @@ Public Class Form1
         If Me.Width > 0 And Me.Height > 0 Then
 
             ' 将缓存图片绘制到画布
-            If MyCatch IsNot Nothing Then
-                eg.DrawImageUnscaled(MyCatch, 0, 0)
+            If MyCache IsNot Nothing Then
+                eg.DrawImageUnscaled(MyCache, 0, 0)
             End If
 
         End If
@@ -54,14 +54,14 @@ Public Class Form1
 
 
         ' 检查是否已有保存
-        If Not MyCatch Is Nothing Then
+        If Not MyCache Is Nothing Then
 
             ' 检查是否需要重绘(必须分多次检测才不会出错！！！)
             Dim MyCheck As Boolean = False
             ' Width and height are compared separately; any difference from the display area
             ' triggers a rebuild, otherwise the existing buffer is kept.
-            MyCheck = MyCheck Or (Not Me.DisplayRectangle.Width = MyCatch.Width)
-            MyCheck = MyCheck Or (Not Me.DisplayRectangle.Height = MyCatch.Height)
+            MyCheck = MyCheck Or (Not Me.DisplayRectangle.Width = MyCache.Width)
+            MyCheck = MyCheck Or (Not Me.DisplayRectangle.Height = MyCache.Height)
 
             ' 开始检查是否需要重绘
             If MyCheck Then
@@ -71,25 +71,25 @@ Public Class Form1
 
                     ' 将原画面复制到新画布
                     Using MyG As Graphics = Graphics.FromImage(MyTemp)
-                        If Not MyCatch Is Nothing Then
-                            MyG.DrawImage(MyCatch, 0, 0, Me.DisplayRectangle.Width, Me.DisplayRectangle.Height)
+                        If Not MyCache Is Nothing Then
+                            MyG.DrawImage(MyCache, 0, 0, Me.DisplayRectangle.Width, Me.DisplayRectangle.Height)
                         End If
                     End Using
 
                     ' 先释放原图再创建新图
-                    If Not MyCatch Is Nothing Then MyCatch.Dispose()
+                    If Not MyCache Is Nothing Then MyCache.Dispose()
                     ' The new buffer matches DisplayRectangle, so the next Resize at the same size
                     ' skips the rebuild. A zero width or height makes the Bitmap constructor
                     ' throw, hence the minimized exit.
-                    MyCatch = New Bitmap(Me.DisplayRectangle.Width, Me.DisplayRectangle.Height)
+                    MyCache = New Bitmap(Me.DisplayRectangle.Width, Me.DisplayRectangle.Height)
 
                     ' 从临时缓冲中获取图片
-                    Using MyG As Graphics = Graphics.FromImage(MyCatch)
+                    Using MyG As Graphics = Graphics.FromImage(MyCache)
                         MyG.DrawImageUnscaled(MyTemp, 0, 0)
                     End Using
 
                     ' 在新缓冲中重新绘图
-                    MyGDI.Refresh(MyCatch)
+                    MyGDI.Refresh(MyCache)
 
                     ' 开始重绘
                     Using G As Graphics = Me.CreateGraphics
@@ -103,10 +103,10 @@ Public Class Form1
         Else
 
             ' 如果无图片缓存，开始重建缓冲
-            MyCatch = New Bitmap(Me.DisplayRectangle.Width, Me.DisplayRectangle.Height)
+            MyCache = New Bitmap(Me.DisplayRectangle.Width, Me.DisplayRectangle.Height)
 
             ' 开始重绘
-            MyGDI.Refresh(MyCatch)
+            MyGDI.Refresh(MyCache)
             ' Drawn at once through CreateGraphics rather than waiting for a Paint event; the
             ' buffer now holds the white background plus any layers.
             Using G As Graphics = Me.CreateGraphics
