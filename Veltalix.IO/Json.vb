@@ -53,29 +53,29 @@ Public Class Json
     ''' <exception cref="System.Exception">无效的'\'指代,如只需输入'\'字符,请使用'\\'</exception>
     Private Function getValueStr(ByVal str As String) As Object
         Dim value As String = ""
-        Dim ckzt As Boolean = False
+        Dim escaping As Boolean = False
         For i As Integer = 0 To str.Length - 1
             Select Case str(i)
                 Case "\"c
-                    If ckzt = True Then
+                    If escaping = True Then
                         value += "\"
-                        ckzt = False
+                        escaping = False
                     Else
-                        ckzt = True
+                        escaping = True
                     End If
                 Case """"c
                     ' Only an escaped quote reaches here.
                     value += str(i)
-                    ckzt = False
+                    escaping = False
                 Case "n"c
-                    If ckzt Then
+                    If escaping Then
                         value += vbNewLine
-                        ckzt = False
+                        escaping = False
                     Else
                         value += str(i)
                     End If
                 Case Else
-                    If ckzt Then Throw New Exception("无效的'\'指代,如只需输入'\'字符,请使用'\\'")
+                    If escaping Then Throw New Exception("无效的'\'指代,如只需输入'\'字符,请使用'\\'")
                     value += str(i)
             End Select
         Next
@@ -93,53 +93,53 @@ Public Class Json
             Dim JsonStr As String = str
             Dim nowObject As ObjectIntegrated = MyObject
             Dim TmpKeyName As String = ""
-            Dim TmpKeyValue2 As String = ""
+            Dim UnescapedValue As String = ""
             Dim TmpKeyValue As String = ""
-            Dim QuoteBoo As Boolean = False
-            Dim ArrayBoo As Boolean = False
+            Dim InQuotes As Boolean = False
+            Dim InArray As Boolean = False
             For tmpI As Integer = 1 To Len(JsonStr) - 2
-                Dim str1 As String = JsonStr.Substring(tmpI, 1)
-                Select Case str1
+                Dim Character As String = JsonStr.Substring(tmpI, 1)
+                Select Case Character
                     Case ":"
-                        If QuoteBoo = False And ArrayBoo = False Then
+                        If InQuotes = False And InArray = False Then
                             TmpKeyName = TmpKeyValue.Trim
                             TmpKeyValue = ""
                         Else
-                            TmpKeyValue += str1
+                            TmpKeyValue += Character
                         End If
 
                     Case ","
-                        If QuoteBoo = False And ArrayBoo = False Then
+                        If InQuotes = False And InArray = False Then
                             If TmpKeyName <> "" Then
-                                TmpKeyValue2 = getValueStr(TmpKeyValue)
+                                UnescapedValue = getValueStr(TmpKeyValue)
 
                                 Dim tmpItem As New ObjectItem
                                 tmpItem.Name = TmpKeyName
-                                tmpItem.Value = TmpKeyValue2
+                                tmpItem.Value = UnescapedValue
                                 nowObject.Items.Add(tmpItem)
                                 TmpKeyName = ""
                                 TmpKeyValue = ""
                             End If
                         Else
-                            TmpKeyValue += str1
+                            TmpKeyValue += Character
                         End If
                     Case """"
                         ' A quote after an odd run of '\' inside a quoted value is part of it.
-                        If QuoteBoo And (TmpKeyValue.Length - TmpKeyValue.TrimEnd("\"c).Length) Mod 2 = 1 Then
-                            TmpKeyValue += str1
+                        If InQuotes And (TmpKeyValue.Length - TmpKeyValue.TrimEnd("\"c).Length) Mod 2 = 1 Then
+                            TmpKeyValue += Character
                         Else
-                            QuoteBoo = Not QuoteBoo
+                            InQuotes = Not InQuotes
                         End If
                     Case " "
-                        If QuoteBoo = True Or ArrayBoo Then
+                        If InQuotes = True Or InArray Then
                             TmpKeyValue += " "
                         End If
                     Case "["
-                        ArrayBoo = True
-                        TmpKeyValue += str1
+                        InArray = True
+                        TmpKeyValue += Character
                     Case "]"
-                        ArrayBoo = False
-                        TmpKeyValue += str1
+                        InArray = False
+                        TmpKeyValue += Character
                     Case "{"
                         Dim TmpObj As New ObjectIntegrated(nowObject)
                         TmpObj.Name = TmpKeyName
@@ -148,11 +148,11 @@ Public Class Json
                         TmpKeyName = ""
                     Case "}"
                         If TmpKeyName <> "" Then
-                            TmpKeyValue2 = getValueStr(TmpKeyValue)
+                            UnescapedValue = getValueStr(TmpKeyValue)
 
                             Dim TmpItem As New ObjectItem
                             TmpItem.Name = TmpKeyName
-                            TmpItem.Value = TmpKeyValue2
+                            TmpItem.Value = UnescapedValue
                             nowObject.Items.Add(TmpItem)
                             TmpKeyValue = ""
                             TmpKeyName = ""
@@ -164,15 +164,15 @@ Public Class Json
                     Case vbCr
                         TmpKeyValue += ""
                     Case Else
-                        TmpKeyValue += str1
+                        TmpKeyValue += Character
                 End Select
             Next
             If TmpKeyName <> "" Then
-                TmpKeyValue2 = getValueStr(TmpKeyValue)
+                UnescapedValue = getValueStr(TmpKeyValue)
 
                 Dim TmpItem As New ObjectItem
                 TmpItem.Name = TmpKeyName
-                TmpItem.Value = TmpKeyValue2
+                TmpItem.Value = UnescapedValue
                 nowObject.Items.Add(TmpItem)
                 TmpKeyValue = ""
             End If

@@ -35,13 +35,13 @@ Public Class JsonFile
     Protected Overridable Sub LoadFromFile()
         If File.Exists(MyPath) = True Then
             Using FS As FileStream = File.OpenRead(MyPath)
-                Dim tmpstr(FS.Length - 1) As Byte
-                FS.Read(tmpstr, 0, FS.Length)
+                Dim FileBytes(FS.Length - 1) As Byte
+                FS.Read(FileBytes, 0, FS.Length)
 
 
-                Dim SettingsFileName As String = MyEncoder.GetString(tmpstr).Trim
+                Dim FileText As String = MyEncoder.GetString(FileBytes).Trim
                 FS.Close()
-                Me.LoadFromString(SettingsFileName)
+                Me.LoadFromString(FileText)
             End Using
         Else
             Dim TmpDirectory As String = System.IO.Path.GetDirectoryName(System.IO.Path.GetFullPath(MyPath))
@@ -59,9 +59,9 @@ Public Class JsonFile
             File.Delete(MyPath)
         End If
         Using FS As FileStream = File.OpenWrite(MyPath)
-            Dim tmpstr() As Byte = MyEncoder.GetBytes(MyBase.Object.ToString(0))
+            Dim FileBytes() As Byte = MyEncoder.GetBytes(MyBase.Object.ToString(0))
 
-            FS.Write(tmpstr, 0, tmpstr.Length)
+            FS.Write(FileBytes, 0, FileBytes.Length)
             FS.Close()
         End Using
     End Sub

@@ -35,13 +35,13 @@ Public Class JsonFileWithEncryption
     Protected Overrides Sub LoadFromFile()
         If File.Exists(MyBase.Path) = True Then
             Using FS As FileStream = File.OpenRead(MyBase.Path)
-                Dim tmpstr(FS.Length - 1) As Byte
-                FS.Read(tmpstr, 0, FS.Length)
+                Dim FileBytes(FS.Length - 1) As Byte
+                FS.Read(FileBytes, 0, FS.Length)
 
-                Call Encryption(tmpstr)
-                Dim SettingsFileName As String = Encoding.UTF8.GetString(tmpstr).Trim
+                Call Encryption(FileBytes)
+                Dim FileText As String = Encoding.UTF8.GetString(FileBytes).Trim
                 FS.Close()
-                Me.LoadFromString(SettingsFileName)
+                Me.LoadFromString(FileText)
             End Using
         Else
             Dim TmpDirectory As String = System.IO.Path.GetDirectoryName(System.IO.Path.GetFullPath(MyBase.Path))
@@ -59,9 +59,9 @@ Public Class JsonFileWithEncryption
             File.Delete(MyBase.Path)
         End If
         Using FS As FileStream = File.OpenWrite(MyBase.Path)
-            Dim tmpstr() As Byte = Encoding.UTF8.GetBytes(MyBase.Object.ToString(0))
-            Call Encryption(tmpstr)
-            FS.Write(tmpstr, 0, tmpstr.Length)
+            Dim FileBytes() As Byte = Encoding.UTF8.GetBytes(MyBase.Object.ToString(0))
+            Call Encryption(FileBytes)
+            FS.Write(FileBytes, 0, FileBytes.Length)
             FS.Close()
         End Using
     End Sub
