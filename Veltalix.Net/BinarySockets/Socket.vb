@@ -102,8 +102,8 @@ Namespace BinarySockets
                         MyFile = New BinaryFile(LIPath, LIAllLen, LINewPath)
                         MyStream = System.IO.File.Open(MyFile.Path, IO.FileMode.Create)
                         Dim LIBack(DATA_LENGTH_SEND - 1) As Byte
-                        LIBack(0) = 255
-                        LIBack(1) = 3
+                        LIBack(0) = ProtocolType.Reply
+                        LIBack(1) = ProtocolType.File
                         LIBack(2) = 1
                         MyBase.Base.Send(LIBack)
                     End If
@@ -184,7 +184,7 @@ Namespace BinarySockets
         Public Sub SendBeat()
             Try
                 Dim LIBack(DATA_LENGTH_SEND - 1) As Byte
-                LIBack(0) = 1
+                LIBack(0) = ProtocolType.Beat
                 MyBase.Base.Send(LIBack)
             Catch ex As Exception
                 RaiseError(Me, ex)
@@ -195,7 +195,7 @@ Namespace BinarySockets
             Try
                 If bytes.Length <= DATA_LENGTH Then
                     Dim LIBack(DATA_LENGTH_SEND - 1) As Byte
-                    LIBack(0) = 2
+                    LIBack(0) = ProtocolType.Byte
                     LIBack(1) = 1
                     LIBack(2) = bytes.Length Mod 256
                     LIBack(3) = bytes.Length \ 256
@@ -205,7 +205,7 @@ Namespace BinarySockets
                     For I = 0 To bytes.Length - 1 Step DATA_LENGTH
                         Dim LIBack(DATA_LENGTH_SEND - 1) As Byte
                         Dim LILen As Integer = DATA_LENGTH
-                        LIBack(0) = 2
+                        LIBack(0) = ProtocolType.Byte
                         LIBack(1) = 3
                         If I = 0 Then LIBack(1) = 2
                         If I + DATA_LENGTH >= bytes.Length Then

@@ -25,20 +25,20 @@ Public Class TcpClient
     End Sub
 
     Private Sub ConnectThread()
-        Dim LILastTick As Long = Environment.TickCount
-        Dim LILastTick2 As Long = Environment.TickCount
+        Dim LastBeatTick As Long = Environment.TickCount
+        Dim LastTryTick As Long = Environment.TickCount
         Do While MyWork
             If Connected Then
                 If gKeepTime > 0 Then
-                    If Environment.TickCount - LILastTick >= gKeepTime Then
+                    If Environment.TickCount - LastBeatTick >= gKeepTime Then
                         CType(Socket, Socket).SendBeat()
-                        LILastTick = Environment.TickCount
+                        LastBeatTick = Environment.TickCount
                     End If
                 End If
             End If
-            If Environment.TickCount - LILastTick2 >= gTryTime Then
+            If Environment.TickCount - LastTryTick >= gTryTime Then
                 Connect()
-                LILastTick2 = Environment.TickCount
+                LastTryTick = Environment.TickCount
             End If
             System.Threading.Thread.Sleep(1)
         Loop
