@@ -30,7 +30,7 @@ namespace Veltalix.UI.Tiles.Dealer
 		/// Zero means add mode; any other value is the record ID that RunAsEdit loaded and that OK
 		/// later updates.
 		/// </summary>
-		private long _ProductID = 0;
+		private long _DealerID = 0;
 
 		/// <summary>
 		/// 必需的设计器变量。
@@ -55,13 +55,13 @@ namespace Veltalix.UI.Tiles.Dealer
 		/// Must run after ConnStr is set and before the dialog is shown, so the panels and title
 		/// already hold the stored values.
 		/// </summary>
-		public void RunAsEdit(long pid)
+		public void RunAsEdit(long dealerID)
 		{
-			_ProductID = pid;
+			_DealerID = dealerID;
 
 			using (Veltalix.Data.Tables.Dealer.ExecutionExp exp = new Veltalix.Data.Tables.Dealer.ExecutionExp(_ConnStr))
 			{
-				exp.GetDataByID(pid);
+				exp.GetDataByID(dealerID);
 
 				editPanel1.Text = exp.Structure.Name;
 				editPanel2.Text = exp.Structure.Code;
@@ -112,7 +112,7 @@ namespace Veltalix.UI.Tiles.Dealer
 
 			spellCode = sp.GetPinYinFirstLetters(Name);
 
-			if (_ProductID == 0)
+			if (_DealerID == 0)
 			{
 				using (Veltalix.Data.Tables.Dealer.ExecutionExp exp = new Veltalix.Data.Tables.Dealer.ExecutionExp(_ConnStr))
 				{
@@ -147,7 +147,7 @@ namespace Veltalix.UI.Tiles.Dealer
 				{
 					// Loading first keeps fields this dialog never edits, such as payables, at
 					// their stored values when UpdateByID writes the record back.
-					exp.GetDataByID(_ProductID);
+					exp.GetDataByID(_DealerID);
 					exp.Structure.Address = Address;
 					exp.Structure.Code = Code;
 					exp.Structure.Company = Company;

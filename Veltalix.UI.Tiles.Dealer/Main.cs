@@ -14,7 +14,7 @@ namespace Veltalix.UI.Tiles.Dealer
 	/// </summary>
 	public class Main : Base
 	{
-		private SHLB	c01;
+		private SHLB	dealerList;
 
 		public override void Init()
 		{
@@ -22,11 +22,11 @@ namespace Veltalix.UI.Tiles.Dealer
 
 			Logo = Resources.Logo;
 
-			c01 = new SHLB();
-			c01.ConnStr = this.getConnectionVariable("String");
-			c01.Init();
+			dealerList = new SHLB();
+			dealerList.ConnStr = this.getConnectionVariable("String");
+			dealerList.Init();
 
-			MainPanel.Muds.Add("M01", "经销商列表", Resources.Logo, c01);
+			MainPanel.Muds.Add("M01", "经销商列表", Resources.Logo, dealerList);
 
 			MainPanel.MudSelect(0);
 		}
@@ -39,7 +39,7 @@ namespace Veltalix.UI.Tiles.Dealer
 		public override void Destroy()
 		{
 			base.Destroy();
-			c01.Destroy();
+			dealerList.Destroy();
 		}
 	}
 }
