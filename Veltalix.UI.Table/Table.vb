@@ -31,7 +31,7 @@ Partial Public Class Table
 
     Private MyBorderColor As Color
     Private MyHeadLineColor As Color
-    Private MyGirdLineColor As Color
+    Private MyGridLineColor As Color
     Private MyHeadTopColor As Color
     Private MyHeadBottomColor As Color
     Private MyScrollLightColor As Color
@@ -103,7 +103,7 @@ Partial Public Class Table
 
         MyBorderColor = Color.SteelBlue
         MyHeadLineColor = Color.SteelBlue
-        MyGirdLineColor = Color.LightSteelBlue
+        MyGridLineColor = Color.LightSteelBlue
         MyHeadTopColor = Color.White
         MyHeadBottomColor = Color.LightSteelBlue
         MyScrollLightColor = Color.White
@@ -422,10 +422,10 @@ Partial Public Class Table
             End If
         Next
 
-        g.DrawLine(New Pen(Me.MyGirdLineColor), location.X, location.Y, location.X + px, location.Y)
+        g.DrawLine(New Pen(Me.MyGridLineColor), location.X, location.Y, location.X + px, location.Y)
         nTop = location.Y + MyHeadsHeight
         For i = 0 To c
-            g.DrawLine(New Pen(Me.MyGirdLineColor), location.X, nTop + i * UnitHeight, location.X + px, nTop + i * UnitHeight)
+            g.DrawLine(New Pen(Me.MyGridLineColor), location.X, nTop + i * UnitHeight, location.X + px, nTop + i * UnitHeight)
         Next
 
         '输出参数调整为打印时的值，不影响当前显示的值，类变量的不变
@@ -767,12 +767,12 @@ Partial Public Class Table
                     If LineCount + MyVScroll.Value = MyRowIndex Then
                         G.FillRectangle(New SolidBrush(_SelectRowColors.BackgroundColor), 0, C1 - Me.UnitHeight + 1, MyTableRect.Width, UnitHeight - 1)
                     End If
-                    G.DrawLine(New Pen(MyGirdLineColor), 0, C1, Me.Width - 1, C1)
+                    G.DrawLine(New Pen(MyGridLineColor), 0, C1, Me.Width - 1, C1)
                     LineCount += 1
                 Next
 
                 If StatisticsVisiable Then
-                    G.DrawLine(New Pen(MyGirdLineColor), 0, Me.Height - MyHScroll.Height - UnitHeight - 1, Me.Width - 1, Me.Height - MyHScroll.Height - UnitHeight - 1)
+                    G.DrawLine(New Pen(MyGridLineColor), 0, Me.Height - MyHScroll.Height - UnitHeight - 1, Me.Width - 1, Me.Height - MyHScroll.Height - UnitHeight - 1)
                     '在统计行实际没有存贮数据的部分加上背景色
 
                     If MyColumnsWidth < Me.Width Then
@@ -876,7 +876,7 @@ Partial Public Class Table
                             End If
 
                             '画右边的线,nLeft+nWidth
-                            G.DrawLine(New Pen(MyGirdLineColor), nLeft + MyColumnSubs(j).Width, MyHeadsHeight, nLeft + MyColumnSubs(j).Width, Me.Height - 1)
+                            G.DrawLine(New Pen(MyGridLineColor), nLeft + MyColumnSubs(j).Width, MyHeadsHeight, nLeft + MyColumnSubs(j).Width, Me.Height - 1)
                         End If
                     End If
                 Next j
