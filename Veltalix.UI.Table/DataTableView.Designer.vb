@@ -31,7 +31,7 @@ Partial Class DataTableView
         Me.ViewTable1.Location = New System.Drawing.Point(2, 2)
         Me.ViewTable1.Name = "ViewTable1"
         Me.ViewTable1.Size = New System.Drawing.Size(456, 146)
-        Me.ViewTable1.StatisticsVisiable = True
+        Me.ViewTable1.StatisticsVisible = True
         Me.ViewTable1.TabIndex = 0
         Me.ViewTable1.UnitHeight = 22
         '

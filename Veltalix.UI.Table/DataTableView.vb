@@ -18,9 +18,9 @@ Public Class DataTableView
 
     End Sub
     Private Sub DataTableView_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        ' These three values replace the designer's values (StatisticsVisiable True,
+        ' These three values replace the designer's values (StatisticsVisible True,
         ' HeadUnitHeight 0, UnitHeight 22) at run time.
-        ViewTable1.StatisticsVisiable = False
+        ViewTable1.StatisticsVisible = False
         ViewTable1.HeadUnitHeight = 21
         ViewTable1.UnitHeight = 20
         ' Leaves 2 pixels of frame on each side, e.g. a 456x146 grid gives 460x150.

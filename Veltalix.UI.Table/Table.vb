@@ -121,7 +121,7 @@ Partial Public Class Table
         MyColumnIndex = -1
         UnitHeight = 22
         HeadUnitHeight = 21
-        StatisticsVisiable = True
+        StatisticsVisible = True
         UpdateColumns()
     End Sub
 
@@ -143,7 +143,7 @@ Partial Public Class Table
         MyVScroll.Loaction = New Point(Me.Width - ScrollSize, MyHeadsHeight)
         MyVScroll.Size = New Size(ScrollSize, Math.Max(Me.Height - ScrollSize - MyHeadsHeight, 1))
         Dim BodyHeight As Integer = Me.Height - MyHeadsHeight - ScrollSize
-        If StatisticsVisiable Then BodyHeight -= UnitHeight
+        If StatisticsVisible Then BodyHeight -= UnitHeight
         MyTableRect = New Rectangle(0, MyHeadsHeight, Me.Width - ScrollSize, Math.Max(BodyHeight, 0))
     End Sub
 
@@ -254,7 +254,7 @@ Partial Public Class Table
     End Property
 
     '统计行的显示是否可见
-    Public Property StatisticsVisiable() As Boolean
+    Public Property StatisticsVisible() As Boolean
 
     '统计行，用于存放某些数据的合计，平均值等统计值
     Public ReadOnly Property Statistics() As Row
@@ -761,7 +761,7 @@ Partial Public Class Table
                 ' UnitHeight 20, a 40 px header and statistics shown, C2 is 262 and C1 runs 60, 80
                 ' … 260, giving 11 slots. LineCount then feeds RePaintScroll as the visible row
                 ' count.
-                C2 = IIf(StatisticsVisiable, Me.Height - MyHScroll.Height - UnitHeight - 2, Me.Height - MyHScroll.Height - 2)
+                C2 = IIf(StatisticsVisible, Me.Height - MyHScroll.Height - UnitHeight - 2, Me.Height - MyHScroll.Height - 2)
                 For C1 = MyHeadsHeight + Me.UnitHeight To C2 Step UnitHeight
                     ' Highlights the slot whose row index equals the selected row.
                     If LineCount + MyVScroll.Value = MyRowIndex Then
@@ -771,7 +771,7 @@ Partial Public Class Table
                     LineCount += 1
                 Next
 
-                If StatisticsVisiable Then
+                If StatisticsVisible Then
                     G.DrawLine(New Pen(MyGridLineColor), 0, Me.Height - MyHScroll.Height - UnitHeight - 1, Me.Width - 1, Me.Height - MyHScroll.Height - UnitHeight - 1)
                     '在统计行实际没有存贮数据的部分加上背景色
 
@@ -835,7 +835,7 @@ Partial Public Class Table
                             Next
 
                             '画统计行
-                            If StatisticsVisiable Then
+                            If StatisticsVisible Then
                                 C3 = Me.Height - MyHScroll.Height - UnitHeight
                                 G.FillRectangle(New SolidBrush(StatisticsBarColors.BackgroundColor), nLeft + 1, C3, MyColumnSubs(j).Width, UnitHeight)
                                 If MyColumnSubs(j).IsMoney Then  '显示0.00格式

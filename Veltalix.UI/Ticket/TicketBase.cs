@@ -160,7 +160,7 @@ namespace Veltalix.UI.Ticket
                 view.Columns.Add("TotalFinal", "金额", 90, HorizontalAlignment.Right);
                 view.Columns.Add("Status", "状态", 70);
                 view.UpdateColumns();
-                view.StatisticsVisiable = false;
+                view.StatisticsVisible = false;
                 view.Rows.Clear();
                 list.GetDatas();
                 foreach (var t in list.StructureCollection.Cast<Veltalix.Data.Tables.SellList.Structure>().Where(t => t.Code.StartsWith(type + "-")).Reverse())
