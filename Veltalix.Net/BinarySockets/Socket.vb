@@ -43,10 +43,10 @@ Namespace BinarySockets
             Path = MyArgs.Content
         End Sub
 
-        Public Event GetFileComplate(ByVal sender As Object, ByVal e As System.EventArgs)
-        Protected Sub OnGetFileComplate(ByVal sender As Object)
+        Public Event GetFileComplete(ByVal sender As Object, ByVal e As System.EventArgs)
+        Protected Sub OnGetFileComplete(ByVal sender As Object)
             Dim MyArgs As New System.EventArgs
-            RaiseEvent GetFileComplate(sender, MyArgs)
+            RaiseEvent GetFileComplete(sender, MyArgs)
         End Sub
 
         Public Event TransFile(ByVal sender As Object, ByVal e As TransEventArgs)
@@ -122,7 +122,7 @@ Namespace BinarySockets
                         Case 2
                             MyStream.Close()
                             MyStream.Dispose()
-                            OnGetFileComplate(Me)
+                            OnGetFileComplete(Me)
                     End Select
                 Case ProtocolType.Reply
                     Cancel = True

@@ -209,7 +209,7 @@ Public Class NetTests
             Assert.True(client.Connect())
             Dim sock = CType(client.Socket, BinarySockets.Socket)
             AddHandler sock.GetNewFile, Sub(s, e) e.Content = target
-            AddHandler sock.GetFileComplate, Sub(s, e) done = True
+            AddHandler sock.GetFileComplete, Sub(s, e) done = True
             sock.SendBytes(Encoding.UTF8.GetBytes("销售单"))
             Assert.True(WaitFor(Function() srv.Received.Count > 0))
             Assert.Equal("销售单", Encoding.UTF8.GetString(srv.Received(0)))
