@@ -195,16 +195,16 @@ namespace Veltalix.UI.Tiles.Accounts
 
         private void pDoc_PrintPage(object sender, PrintPageEventArgs e)
         {
-            int _Width = 730;
-            if (_PrintLandscape == true) _Width = 1030;
+            int PaperWidth = 730;
+            if (_PrintLandscape == true) PaperWidth = 1030;
 
             Graphics g = e.Graphics; //这个对象代表打印机中的一页纸
 
             Font fontH = new Font("宋体", 18, FontStyle.Bold);
-            g.DrawString(_PrintTitle, fontH, Brushes.Black, _PageLeft + (_Width - g.MeasureString(_PrintTitle, fontH).Width) / 2, _PageTop);
+            g.DrawString(_PrintTitle, fontH, Brushes.Black, _PageLeft + (PaperWidth - g.MeasureString(_PrintTitle, fontH).Width) / 2, _PageTop);
 
-            int _y = _PageTop + 60 + viewTable1.HeadsHeight + viewTable1.UnitHeight * _PageRowCount;
-            g.DrawString("于" + _PrintTime + "打印 第" + _PageNow + "页 共" + _PageCount + "页", new System.Drawing.Font("宋体", 10.5f), Brushes.Black, _PageLeft, _y + 5);
+            int FootTop = _PageTop + 60 + viewTable1.HeadsHeight + viewTable1.UnitHeight * _PageRowCount;
+            g.DrawString("于" + _PrintTime + "打印 第" + _PageNow + "页 共" + _PageCount + "页", new System.Drawing.Font("宋体", 10.5f), Brushes.Black, _PageLeft, FootTop + 5);
                 
             if (_PageNow < _PageCount) //页数未到最后一页
             {

@@ -348,13 +348,12 @@ namespace Veltalix.UI.Tiles.Accounts
 
 		void pDoc_PrintPage(object sender, System.Drawing.Printing.PrintPageEventArgs e)
 		{
-			const int PaperWidth = 730;
-			int PaperWidth1 = PaperWidth;
+			int PaperWidth = 730;
 			if (_PrintLandscape == true)
-				PaperWidth1 = 1030;
+				PaperWidth = 1030;
 			Graphics g = e.Graphics;
 			Font f = new Font("宋体", 18, FontStyle.Bold);
-			g.DrawString(_PrintTitle, f, Brushes.Black, _PageLeft + (PaperWidth1 - g.MeasureString(_PrintTitle, f).Width) / 2, _PageTop);
+			g.DrawString(_PrintTitle, f, Brushes.Black, _PageLeft + (PaperWidth - g.MeasureString(_PrintTitle, f).Width) / 2, _PageTop);
 
 			int y = _PageTop + 60 + dataTable1.HeadsHeight + dataTable1.UnitHeight * _PageRowCount;
 			g.DrawString("于" + _PrintTime + "打印" + " 第" + _PageNow + "页 共" + _PageCount + "页", new Font("宋体", 10.5f), Brushes.Black, _PageLeft, y + 5);
