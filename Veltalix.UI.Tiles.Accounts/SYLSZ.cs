@@ -258,15 +258,15 @@ namespace Veltalix.UI.Tiles.Accounts {
         #region 打印及预览
         private void pDoc_PrintPage(object sender, System.Drawing.Printing.PrintPageEventArgs e)
         {
-            Int32 w = 730;
-            if (this._PrintLandscape) w = 1030;
+            Int32 PaperWidth = 730;
+            if (this._PrintLandscape) PaperWidth = 1030;
 
             Graphics graphics = e.Graphics;
             Font fontTitle = new Font("宋体", 18, FontStyle.Bold);
-            graphics.DrawString(this._PrintTitle, fontTitle, Brushes.Black, (Single)(this._PageLeft + ((w - graphics.MeasureString(this._PrintTitle, fontTitle).Width) / 2)), (Single)this._PageTop);
+            graphics.DrawString(this._PrintTitle, fontTitle, Brushes.Black, this._PageLeft + ((PaperWidth - graphics.MeasureString(this._PrintTitle, fontTitle).Width) / 2), this._PageTop);
 
-            Int32 _DateY = this._PageTop + 60 + this.viewTable1.HeadsHeight + (this.viewTable1.UnitHeight * this._PageRowCount);
-            graphics.DrawString("于" + this._PrintTime + "打印 第" + this._PageNow + "页 共" + this._PageCount + "页", new Font("宋体", 10.5F), Brushes.Black, (Single)this._PageLeft, (Single)(_DateY + 5));
+            Int32 FootTop = this._PageTop + 60 + this.viewTable1.HeadsHeight + (this.viewTable1.UnitHeight * this._PageRowCount);
+            graphics.DrawString("于" + this._PrintTime + "打印 第" + this._PageNow + "页 共" + this._PageCount + "页", new Font("宋体", 10.5F), Brushes.Black, this._PageLeft, FootTop + 5);
 
             if (this._PageNow < this._PageCount)
             {
