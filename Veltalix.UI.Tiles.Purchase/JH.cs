@@ -249,10 +249,10 @@ namespace Veltalix.UI.Tiles.Purchase
 								r["ProductID"].ValueAsLong = execution.Structure.ID;
 								r["Unit"].Value = execution.Structure.Unit;
 
-								r["ProductPrice"].Value = ((Double)((double)execution.Structure.PurchasePrice)).toMoney;
+								r["ProductPrice"].Value = ((Double)execution.Structure.PurchasePrice).toMoney;
 
 								r["Price"].Value = Double.Source(r["ProductPrice"].ValueAsDouble).toMoney;
-								r["SellPrice"].Value = ((Double)((double)execution.Structure.Price)).toMoney;
+								r["SellPrice"].Value = ((Double)execution.Structure.Price).toMoney;
 								r["Total"].Value = Double.Source(r["Amount"].ValueAsDouble * r["Price"].ValueAsDouble).toMoney;
 								base.OnBaseStatistics();
 							}
